@@ -1,0 +1,2 @@
+Partial Class AbstractUserControl
+End Class

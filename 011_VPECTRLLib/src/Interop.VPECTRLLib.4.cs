@@ -1,0 +1,300 @@
+namespace VPECTRLLib
+{
+	using System.Runtime.CompilerServices;
+	using System.Runtime.InteropServices;
+	
+	
+	/// <summary>
+	/// Dispatch interface for _VpeControlEvent Interface
+	/// </summary>
+	[ComImport()]
+	[InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+	[Guid("478CBECF-B53A-46BB-B917-62460EF4F195")]
+	[TypeLibType(TypeLibTypeFlags.FDispatchable)]
+	public interface IVpeControlEvent
+	{
+		
+		/// <summary>
+		/// The control calls these events by dispatch number, not by name, so each DispId must stay
+		/// as it is; renaming a method is harmless, but renumbering sends events to the wrong
+		/// handler.
+		/// </summary>
+		[DispId(1)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void AfterDestroyWindow();
+		
+		[DispId(2)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void DoHelp();
+		
+		/// <summary>
+		/// Action is the print step the control proposes; the handler writes its chosen action back
+		/// through ResultingAction.
+		/// </summary>
+		[DispId(3)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void RequestPrint([In()] int Action, out int ResultingAction);
+		
+		/// <summary>
+		/// Called once per page before that page prints; the value written to ResultingAction goes
+		/// back to the control.
+		/// </summary>
+		[DispId(4)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void BeforePrintNewPage([In()] int page, out int ResultingAction);
+		
+		[DispId(5)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void AfterCloseWindow();
+		
+		[DispId(6)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void DoObjectClicked([In()] int ObjectID);
+		
+		[DispId(7)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void AfterAutoPageBreak();
+		
+		[DispId(8)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void DoUDOPaint();
+		
+		[DispId(9)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void BeforeMail();
+		
+		[DispId(10)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void AfterMail([In()] int Result);
+		
+		[DispId(11)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void DoPrintDevData([In()] int page, out int ResultingAction);
+		
+		/// <summary>
+		/// CanClose is written back to the control, which uses it to decide whether its window may
+		/// close.
+		/// </summary>
+		[DispId(12)]
+		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
+		void RequestClose(out bool CanClose);
+	}
+	
+	/// <summary>
+	/// Dispatch-only event sink for _VpeControlEvent
+	/// </summary>
+	[TypeLibType(TypeLibTypeFlags.FHidden)]
+	[ClassInterface(ClassInterfaceType.None)]
+	public sealed partial class IVpeControlEvent_SinkHelper : IVpeControlEvent
+	{
+		
+		/// <summary>
+		/// Each method forwards one event to its registered delegate. With no delegate registered,
+		/// the event is silently dropped.
+		/// </summary>
+		public void AfterDestroyWindow()
+		{
+			if (m_AfterDestroyWindowDelegate != null) m_AfterDestroyWindowDelegate();
+		}
+		
+		public void DoHelp()
+		{
+			if (m_DoHelpDelegate != null) m_DoHelpDelegate();
+		}
+		
+		/// <summary>
+		/// With no handler registered, b stays at whatever value the control passed in, so the
+		/// control gets its own proposed action back. A registered handler must assign b, because
+		/// the delegate takes it as an out parameter.
+		/// </summary>
+		public void RequestPrint(int a, ref int b)
+		{
+			if (m_RequestPrintDelegate != null) m_RequestPrintDelegate(a, out b);
+		}
+		
+		/// <summary>
+		/// Same rule as RequestPrint: with no handler, the page action the control passed in goes
+		/// back unchanged.
+		/// </summary>
+		public void BeforePrintNewPage(int a, ref int b)
+		{
+			if (m_BeforePrintNewPageDelegate != null) m_BeforePrintNewPageDelegate(a, out b);
+		}
+		
+		public void AfterCloseWindow()
+		{
+			if (m_AfterCloseWindowDelegate != null) m_AfterCloseWindowDelegate();
+		}
+		
+		public void DoObjectClicked(int a)
+		{
+			if (m_DoObjectClickedDelegate != null) m_DoObjectClickedDelegate(a);
+		}
+		
+		public void AfterAutoPageBreak()
+		{
+			if (m_AfterAutoPageBreakDelegate != null) m_AfterAutoPageBreakDelegate();
+		}
+		
+		public void DoUDOPaint()
+		{
+			if (m_DoUDOPaintDelegate != null) m_DoUDOPaintDelegate();
+		}
+		
+		public void BeforeMail()
+		{
+			if (m_BeforeMailDelegate != null) m_BeforeMailDelegate();
+		}
+		
+		public void AfterMail(int a)
+		{
+			if (m_AfterMailDelegate != null) m_AfterMailDelegate(a);
+		}
+		
+		/// <summary>
+		/// With no handler, b goes back to the control with the value it came in with.
+		/// </summary>
+		public void DoPrintDevData(int a, ref int b)
+		{
+			if (m_DoPrintDevDataDelegate != null) m_DoPrintDevDataDelegate(a, out b);
+		}
+		
+		/// <summary>
+		/// With no handler, a keeps the value the control supplied, so the close decision is left
+		/// to the control.
+		/// </summary>
+		public void RequestClose(ref bool a)
+		{
+			if (m_RequestCloseDelegate != null) m_RequestCloseDelegate(out a);
+		}
+		
+		public void AfterControlEnter(TVPEObject a)
+		{
+			if (m_AfterControlEnterDelegate != null) m_AfterControlEnterDelegate(a);
+		}
+		
+		/// <summary>
+		/// With no handler, b keeps the value the caller passed, and the exit decision is left
+		/// unchanged.
+		/// </summary>
+		public void RequestControlExit(TVPEObject a, ref bool b)
+		{
+			if (m_RequestControlExitDelegate != null) m_RequestControlExitDelegate(a, out b);
+		}
+		
+		public void AfterControlExit(TVPEObject a)
+		{
+			if (m_AfterControlExitDelegate != null) m_AfterControlExitDelegate(a);
+		}
+		
+		public void AfterControlChange(TVPEObject a)
+		{
+			if (m_AfterControlChangeDelegate != null) m_AfterControlChangeDelegate(a);
+		}
+		
+		public void AfterFieldChange(TVPEField a)
+		{
+			if (m_AfterFieldChangeDelegate != null) m_AfterFieldChangeDelegate(a);
+		}
+		
+		/// <summary>
+		/// Only code in this assembly can create the sink, so application code cannot build one
+		/// directly.
+		/// </summary>
+		internal IVpeControlEvent_SinkHelper()
+		{
+			// A cookie of zero means no connection is recorded yet.
+			m_dwCookie = 0;
+			// All handlers start as null, so every event is a no-op until a handler is assigned.
+			m_AfterDestroyWindowDelegate = null;
+			m_DoHelpDelegate = null;
+			m_RequestPrintDelegate = null;
+			m_BeforePrintNewPageDelegate = null;
+			m_AfterCloseWindowDelegate = null;
+			m_DoObjectClickedDelegate = null;
+			m_AfterAutoPageBreakDelegate = null;
+			m_DoUDOPaintDelegate = null;
+			m_BeforeMailDelegate = null;
+			m_AfterMailDelegate = null;
+			m_DoPrintDevDataDelegate = null;
+			m_RequestCloseDelegate = null;
+			m_AfterControlEnterDelegate = null;
+			m_RequestControlExitDelegate = null;
+			m_AfterControlExitDelegate = null;
+			m_AfterControlChangeDelegate = null;
+			m_AfterFieldChangeDelegate = null;
+		}
+	}
+	
+	/// <summary>
+	/// _VpeControlEvent Method AfterDestroyWindow for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_AfterDestroyWindowEventHandler();
+	
+	/// <summary>
+	/// _VpeControlEvent Method DoHelp for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_DoHelpEventHandler();
+	
+	/// <summary>
+	/// _VpeControlEvent Method RequestPrint for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_RequestPrintEventHandler([In()] int Action, out int ResultingAction);
+	
+	/// <summary>
+	/// _VpeControlEvent Method BeforePrintNewPage for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_BeforePrintNewPageEventHandler([In()] int page, out int ResultingAction);
+	
+	/// <summary>
+	/// _VpeControlEvent Method AfterCloseWindow for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_AfterCloseWindowEventHandler();
+	
+	/// <summary>
+	/// _VpeControlEvent Method DoObjectClicked for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_DoObjectClickedEventHandler([In()] int ObjectID);
+	
+	/// <summary>
+	/// _VpeControlEvent Method AfterAutoPageBreak for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_AfterAutoPageBreakEventHandler();
+	
+	/// <summary>
+	/// _VpeControlEvent Method DoUDOPaint for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_DoUDOPaintEventHandler();
+	
+	/// <summary>
+	/// _VpeControlEvent Method BeforeMail for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_BeforeMailEventHandler();
+	
+	/// <summary>
+	/// _VpeControlEvent Method AfterMail for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_AfterMailEventHandler([In()] int Result);
+	
+	/// <summary>
+	/// _VpeControlEvent Method DoPrintDevData for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_DoPrintDevDataEventHandler([In()] int page, out int ResultingAction);
+	
+	/// <summary>
+	/// _VpeControlEvent Method RequestClose for Event sink
+	/// </summary>
+	[ComVisible(false)]
+	public delegate void IVpeControlEvent_RequestCloseEventHandler(out bool CanClose);
+}
