@@ -468,6 +468,26 @@ namespace TORLATIX.Basics {
       /// </summary>
       SearchPath = 0x10000,
       /// <summary>
+      /// Im ?bergebenen Verzeichnis, im Assemblyverzeichnis und im Applikationsverzeichnis suchen
+      /// </summary>
+      SearchAppDir = ExtraDir | AsmPath | AppPath,
+      /// <summary>
+      /// Im SubOrdner dieser Verzeichnisse suchen
+      /// </summary>
+      SearchBelowAppPath = ExtraSubDir | AsmSubPath | AppSubPath,
+      /// <summary>
+      /// Zuletzt auch in allen Unterverzeichnissen der durchsuchten Verzeichnisse suchen
+      /// </summary>
+      SearchSubDirs = 0x40,
+      /// <summary>
+      /// SearchSubDirs nur im Assembly- und Applikationsverzeichnis
+      /// </summary>
+      SubDirsOnlyOnApp = 0x80,
+      /// <summary>
+      /// Im gemeinsamen TORLATIX-Verzeichnis suchen
+      /// </summary>
+      SearchInTORLATIXFolder = 0x100,
+      /// <summary>
       /// Alle Suchparameter verwenden
       /// </summary>
       All = -1,
@@ -550,6 +570,33 @@ namespace TORLATIX.Basics {
         sFileToFind = Path.Combine(sFileToFind, Filename);
         if (File.Exists(sFileToFind)) {
           bFileFound = true;
+        }
+      }
+
+      //-4- TORLATIX-Verzeichnis
+      if (!bFileFound && ((Flags & eBASearchFlags.SearchInTORLATIXFolder) != 0)) {
+        sFileToFind = Path.Combine(TORLATIXDefs.AbsCommonCompanyDataPath, Filename);
+        if (File.Exists(sFileToFind)) {
+          bFileFound = true;
+        }
+      }
+
+      //-5- Unterverzeichnisse der durchsuchten Verzeichnisse
+      if (!bFileFound && ((Flags & eBASearchFlags.SearchSubDirs) != 0)) {
+        bool bOnlyApp = (Flags & eBASearchFlags.SubDirsOnlyOnApp) != 0;
+        string[] sDirs = { (Flags & eBASearchFlags.ExtraDir) != 0 && !bOnlyApp ? ExtraDir : "",
+                           (Flags & eBASearchFlags.AsmPath) != 0 ? AssemblyDir : "",
+                           (Flags & eBASearchFlags.AppPath) != 0 ? AppDomain.CurrentDomain.BaseDirectory : "",
+                           (Flags & eBASearchFlags.SearchInTORLATIXFolder) != 0 && !bOnlyApp ? TORLATIXDefs.AbsCommonCompanyDataPath : "" };
+        foreach (string sDir in sDirs) {
+          if (sDir.Length > 0 && Directory.Exists(sDir)) {
+            string[] sFound = Directory.GetFiles(sDir, Filename, SearchOption.AllDirectories);
+            if (sFound.Length > 0) {
+              sFileToFind = sFound[0];
+              bFileFound = true;
+              break;
+            }
+          }
         }
       }
 

@@ -92,7 +92,14 @@ namespace TORLATIX.DebugUtilities
       Performance = 0x00000800,
       InfoImportant = 0x00001000,
       InfoSystem = 0x00002000,
-      InfoNotBlockable = 0x00004000
+      InfoNotBlockable = 0x00004000,
+      WriteToLocalLog = 0x00008000,
+
+      // the names that the callers of later versions use for the types above
+      ERROR = Error,
+      Errors = Error,
+      FUNCTION_BOUNDARIES = FunctionExecute,
+      DATA_DUMP = DebugInfo
     }
 
     #endregion

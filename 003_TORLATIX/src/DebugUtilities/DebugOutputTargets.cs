@@ -21,7 +21,7 @@ namespace TORLATIX.DebugUtilities
     /// Typed messages are always tagged with the class Unknown, which gets the "CXX" tag when class
     /// info is on.
     /// </summary>
-    public static void WriteTypedMessage( DebMsgTypes MsgType, string ClassName, string ProcName, string Message, uint Indent )
+    public static void WriteTypedMessage( DebMsgTypes MsgType, string ClassName, string ProcName, string Message, uint Indent = 0 )
     {
       if( ms_MyOutputInstance == null )
       {
