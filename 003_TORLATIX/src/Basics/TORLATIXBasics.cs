@@ -30,9 +30,9 @@ namespace TORLATIX.Basics {
 
     public string GetAppPathAndName() {
       // CodeBase is a URI with forward slashes, so the returned path keeps forward slashes and any
-      // escaped characters such as %20.
+      // escaped characters such as %20. A rooted Unix path keeps its leading "/".
       string sName = Assembly.GetExecutingAssembly().GetName().CodeBase;
-      sName = sName.Replace(@"file:///", "");
+      sName = sName.Replace(@"file:///", Path.DirectorySeparatorChar == '/' ? "/" : "");
       return sName;
     }
 

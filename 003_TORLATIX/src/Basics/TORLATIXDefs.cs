@@ -22,19 +22,19 @@ namespace TORLATIX.Basics {
       get {
         // These are relative paths, for example "TORLATIX\ValvaRia8"; combine them with
         // AbsCommonDataPath or AbsUserDataPath to get a full path.
-        return csCompanyName + @"\" + csValvaRia8;
+        return Path.Combine(csCompanyName, csValvaRia8);
       }
     }
 
     public static string AppDataPathW8Settings {
       get {
-        return csCompanyName + @"\" + csValvaRia8 + @"\" + csSettingsSubFolder;
+        return Path.Combine(csCompanyName, csValvaRia8, csSettingsSubFolder);
       }
     }
 
     public static string AppDataPathMiscSettings {
       get {
-        return csCompanyName + @"\" + csMiscSubFolder + @"\" + csSettingsSubFolder;
+        return Path.Combine(csCompanyName, csMiscSubFolder, csSettingsSubFolder);
       }
     }
 
@@ -92,7 +92,7 @@ namespace TORLATIX.Basics {
       get {
         // Get the default application name
         try {
-          string name = AppDomain.CurrentDomain.SetupInformation.ApplicationName;
+          string name = AppDomain.CurrentDomain.SetupInformation.ApplicationName ?? AppDomain.CurrentDomain.FriendlyName;
           // The name is cut at its first dot, so "My.App.exe" gives "My"; a name starting with a
           // dot keeps the dot.
           int namepos = name.IndexOf('.');

@@ -215,7 +215,7 @@ namespace TORLATIX.Basics
 				// are ignored. The "NoLanguage" entry is probed as well.
 				foreach( DictionaryEntry iref in m_oIsoCode )
 				{
-					sFileName = System.IO.Path.Combine(m_oBaseDir.FullName, ((ISOLanguage)iref.Value).sValvaRiaName+"\\"+((ISOLanguage)iref.Value).sValvaRiaName+"_"+ m_sAppName +".lng");
+					sFileName = System.IO.Path.Combine(m_oBaseDir.FullName, ((ISOLanguage)iref.Value).sValvaRiaName+Path.DirectorySeparatorChar+((ISOLanguage)iref.Value).sValvaRiaName+"_"+ m_sAppName +".lng");
 					if (System.IO.File.Exists (sFileName))
 						iLngFileCount++;
 				}
@@ -242,7 +242,7 @@ namespace TORLATIX.Basics
 					iLngFileCount = 0; string sFileName;
 					foreach( DictionaryEntry iref in m_oIsoCode )
 					{
-						sFileName = System.IO.Path.Combine(m_oBaseDir.FullName, ((ISOLanguage)iref.Value).sValvaRiaName+"\\"+((ISOLanguage)iref.Value).sValvaRiaName+".lng");
+						sFileName = System.IO.Path.Combine(m_oBaseDir.FullName, ((ISOLanguage)iref.Value).sValvaRiaName+Path.DirectorySeparatorChar+((ISOLanguage)iref.Value).sValvaRiaName+".lng");
 						if (System.IO.File.Exists (sFileName))
 							iLngFileCount++;
 					}
@@ -306,7 +306,7 @@ namespace TORLATIX.Basics
 												 */
 					foreach( DictionaryEntry item in m_oIsoCode )
 					{
-						FileName = System.IO.Path.Combine(m_oBaseDir.FullName, ((ISOLanguage)item.Value).sValvaRiaName+"\\"+((ISOLanguage)item.Value).sValvaRiaName+"_"+ m_sAppName +".lng");
+						FileName = System.IO.Path.Combine(m_oBaseDir.FullName, ((ISOLanguage)item.Value).sValvaRiaName+Path.DirectorySeparatorChar+((ISOLanguage)item.Value).sValvaRiaName+"_"+ m_sAppName +".lng");
 						if (System.IO.File.Exists (FileName))
 						{	/*
 							 * Found a lng file - add this language to the list of available languages
@@ -322,7 +322,7 @@ namespace TORLATIX.Basics
 												 */
 					foreach( DictionaryEntry item in m_oIsoCode )
 					{
-						FileName = System.IO.Path.Combine(m_oBaseDir.FullName, ((ISOLanguage)item.Value).sValvaRiaName+"\\"+((ISOLanguage)item.Value).sValvaRiaName+".lng");
+						FileName = System.IO.Path.Combine(m_oBaseDir.FullName, ((ISOLanguage)item.Value).sValvaRiaName+Path.DirectorySeparatorChar+((ISOLanguage)item.Value).sValvaRiaName+".lng");
 						/*
 						 * This might be one of the folders that is named as a language, but isn't a language directory;
 						 * therefore we need to check whether file $LngName\$LngName.lng exists
@@ -380,10 +380,10 @@ namespace TORLATIX.Basics
 				case eLngFileMode.AppScanEx:	FileName = System.IO.Path.Combine(m_oBaseDir.FullName, ((ISOLanguage)m_oIsoCode[NewLanguage]).sValvaRiaName+"_"+ m_sAppName +".lng");
 												break;
 				case eLngFileMode.AppOther :
-					FileName = System.IO.Path.Combine( m_oBaseDir.FullName, ((ISOLanguage)m_oIsoCode[NewLanguage]).sValvaRiaName+"\\"+((ISOLanguage)m_oIsoCode[NewLanguage]).sValvaRiaName+"_"+ m_sAppName +".lng");
+					FileName = System.IO.Path.Combine( m_oBaseDir.FullName, ((ISOLanguage)m_oIsoCode[NewLanguage]).sValvaRiaName+Path.DirectorySeparatorChar+((ISOLanguage)m_oIsoCode[NewLanguage]).sValvaRiaName+"_"+ m_sAppName +".lng");
 					break;
 				case eLngFileMode.AppValvaRia8:
-					FileName = System.IO.Path.Combine(m_oBaseDir.FullName, ((ISOLanguage)m_oIsoCode[NewLanguage]).sValvaRiaName+"\\"+((ISOLanguage)m_oIsoCode[NewLanguage]).sValvaRiaName+".lng");
+					FileName = System.IO.Path.Combine(m_oBaseDir.FullName, ((ISOLanguage)m_oIsoCode[NewLanguage]).sValvaRiaName+Path.DirectorySeparatorChar+((ISOLanguage)m_oIsoCode[NewLanguage]).sValvaRiaName+".lng");
 					break;
 			}
 			// The current language is only changed, and listeners are only notified, when the file

@@ -237,7 +237,7 @@ namespace TORLATIX.Basics
       else
       {
         // The relative path below the common data folder is CompanyName\AppName\SettingsSubFolder.
-        BuildDocumentPath( TORLATIXDefs.CompanyName + @"\" + mAppName + @"\" + TORLATIXDefs.SettingsSubFolder,
+        BuildDocumentPath( Path.Combine( TORLATIXDefs.CompanyName, mAppName, TORLATIXDefs.SettingsSubFolder ),
                            "", mDocument );
       }
     }
