@@ -68,9 +68,9 @@ Public Class frmViewerSearch
             m_viewerMDBOnly = m_config.GetBool("Path", "ViewerMDBOnly", False)
             m_dbFieldMap = m_config.GetStrings("General", "dbFieldMap", "MANHOLE=S_STARTNODE;SECTIONNAME=S_SECTIONNAME", ";"c)
 
-            m_config.Set("Path", "ProjectPaths", m_searchPath(0))
+            m_config.Set("Path", "ProjectPaths", String.Join(";", m_searchPath))
             m_config.Set("Path", "Viewer", m_viewerExe)
-            m_config.Set("Path", "ViewerMDBOnly", False)
+            m_config.Set("Path", "ViewerMDBOnly", m_viewerMDBOnly)
             m_config.Set("General", "dbFieldMap", m_config.GetString("General", "dbFieldMap", "MANHOLE=S_STARTNODE;SECTIONNAME=S_SECTIONNAME"))
 
             txtOutput.Text &= "INI-file     : " & m_config.DocumentFullName & vbCrLf
@@ -143,7 +143,7 @@ Public Class frmViewerSearch
             For Each Dir As String In System.IO.Directory.GetDirectories(path, "DB", System.IO.SearchOption.AllDirectories) 'get all subdirs
 
                 txtOutput.Text &= "Directory: " & Dir & vbCrLf
-                For Each MDB As String In System.IO.Directory.GetFiles(Dir, "*.mdb", System.IO.SearchOption.TopDirectoryOnly) 'get all mdb's in db dir
+                For Each MDB As String In System.IO.Directory.GetFiles(Dir, "*.mdb", System.IO.SearchOption.TopDirectoryOnly).OrderBy(Function(f) Not f.EndsWith("_viewer.mdb")) 'get all mdb's in db dir, _viewer.mdb first
                     lblStatus.Text = strSearch.Text & " " & MDB
                     Application.DoEvents()
                     ' _viewer.mdb files are tried first. EndsWith is case-sensitive, although the
@@ -326,7 +326,7 @@ Public Class frmViewerSearch
         Call StartSearch()
     End Sub
 
-    Private Sub txtParam_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub txtParam_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cboParam.TextChanged
         btnStartSearch.Enabled = cboParam.Text <> "" And txtValue.Text <> ""
     End Sub
 
