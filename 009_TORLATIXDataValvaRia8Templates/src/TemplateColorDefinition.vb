@@ -1,6 +1,6 @@
 ''' <summary>
-''' Colour entry with a level and two texts. The values are stored as given, and nothing here links
-''' Level to Color or checks their range.
+''' Colour entry with a level, a button caption and two texts. The values are stored as given, and
+''' nothing here links Level to Color or checks their range.
 ''' </summary>
 Public Class TemplateColorDefinition
 
@@ -21,6 +21,16 @@ Public Class TemplateColorDefinition
         End Get
         Set(ByVal value As String)
             m_Level = value
+        End Set
+    End Property
+
+    Private m_Caption As String
+    Public Property Caption() As String
+        Get
+            Return m_Caption
+        End Get
+        Set(ByVal value As String)
+            m_Caption = value
         End Set
     End Property
 

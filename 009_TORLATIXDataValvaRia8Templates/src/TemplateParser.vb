@@ -142,7 +142,6 @@ Public Class TemplateParser
         Dim strContent As String = ""
 
         Try
-            Dim line_resume As String = ""
             If Not System.IO.File.Exists(SPath) Then Exit Sub
 
             oReader = New StreamReader(SPath)
@@ -168,12 +167,14 @@ Public Class TemplateParser
 
                         If oField.Modified Then
                             If strContent.Contains(oField.ToString) Then
+                                Dim line_resume As String = ""
                                 For Each oItem As AnItem In oField.Items
                                     ' Only items whose value does not already appear in the
-                                    ' section text are appended, each as a new "ListItem="
+                                    ' section text are appended, each as a new "ListItem=key|value"
+                                    ' (the value alone for an item without a key)
                                     ' line after a CRLF.
                                     If Not oField.ToString.Contains(oItem.value) Then _
-                                        line_resume += String.Format("{0}ListItem={1}", Chr(13) & Chr(10), oItem.value)
+                                        line_resume += String.Format("{0}ListItem={1}{2}", Chr(13) & Chr(10), IIf(oItem.Key Is Nothing, "", oItem.Key & "|"), oItem.value)
                                 Next
 
                                 ' The old text is kept so Replace can find it. Count 1
@@ -192,8 +193,9 @@ Public Class TemplateParser
             oReader.Close()
 
             ' The attribute is reset to Normal so a read-only file can be opened for writing;
-            ' this also clears any other attributes. After writing, the file is marked
-            ' read-only again.
+            ' this also clears any other attributes. After writing, the file gets its own
+            ' attributes again.
+            Dim oAttributes As FileAttributes = File.GetAttributes(SPath)
             File.SetAttributes(SPath, FileAttributes.Normal)
 
             oFileStream = New FileStream(SPath, FileMode.Create, FileAccess.Write, FileShare.Write)
@@ -204,7 +206,7 @@ Public Class TemplateParser
                 End If
             End If
 
-            File.SetAttributes(SPath, FileAttributes.ReadOnly)
+            File.SetAttributes(SPath, oAttributes)
 
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Write into template error")
@@ -1019,7 +1021,7 @@ Public Class TemplateParser
                         If StrContains(strNamePart.ToUpper, "BUTTONCOLOR" & iLevel) Then
                             oColorDefinition.Color = CLng(strValue)
                         ElseIf StrContains(strNamePart.ToUpper, "BUTTONCAPTION" & iLevel) Then
-                            oColorDefinition.Level = strValue
+                            oColorDefinition.Caption = strValue
                         ElseIf StrContains(strNamePart.ToUpper, "TEXTA" & iLevel) Then
                             ' The marker <vbCrLf> in the template becomes a real line break.
                             oColorDefinition.TextA = Replace(strValue, "<vbCrLf>", vbCrLf)

@@ -82,20 +82,21 @@ Public Class TemplateStaticField
         Dim oHeaderExpression, oStatBitsExpression, oToolTipExpression, oListItemExpression As Regex
         oStatBitsExpression = New Regex("StatBits")
         oHeaderExpression = New Regex("Header")
-        oToolTipExpression = New Regex("Tooltip")
+        oToolTipExpression = New Regex("ToolTip", RegexOptions.IgnoreCase)
         oListItemExpression = New Regex("ListItem")
 
 
         InputRequired = True
 
         ' NextMatch never returns Nothing. After the last match it returns an empty match with
-        ' Index 0, which the Index > 0 test catches, and this field's slice then ends 100
-        ' characters after its start.
+        ' Index 0, which the Index > 0 test catches, and this field's slice then ends at the
+        ' next section header, or at the end of the text.
         If (Not oMatch.NextMatch Is Nothing) AndAlso (oMatch.NextMatch.Index > 0) Then
             Me.intNextElementStartIndex = oMatch.NextMatch.Index
         Else
             'Might as well be the last statfield in the template
-            Me.intNextElementStartIndex = intPos + 100
+            Me.intNextElementStartIndex = strText.IndexOf(vbLf & "[", intPos) + 1
+            If Me.intNextElementStartIndex = 0 Then Me.intNextElementStartIndex = strText.Length
         End If
 
         ' The trimmed slice becomes the text that ToString returns. The untrimmed copy below
@@ -142,9 +143,7 @@ Public Class TemplateStaticField
                     intValueStartPos = oToolTipExpression.Match(strValueString).Index + Len("ToolTip=")
                     'Extract String Value
                     intVarLen = Me.GetElementValueLength(intValueStartPos, strValueString)
-                    ' This runs only when "Tooltip" occurs exactly once. The match is
-                    ' case-sensitive, so "ToolTip" is not found. Len("ToolTip=") has the same
-                    ' length as "Tooltip=", so the offset still lands on the value.
+                    ' This runs only when "ToolTip" occurs exactly once, in any case.
                     intElementPos = intPos + oToolTipExpression.Match(strValueString).Index
 
                     'Assign ToolTip value
@@ -346,7 +345,7 @@ Public Class TemplateStaticField
     End Property
 
     ''' <summary>
-    ''' The start of the next field's match, or 100 past this field's start for the last field.
+    ''' The start of the next field's match, or for the last field the start of the next section.
     ''' It is 0 for fields not built by parsing.
     ''' </summary>
     Public ReadOnly Property NextElementIndex() As Integer
