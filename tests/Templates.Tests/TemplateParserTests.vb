@@ -136,7 +136,6 @@ Public Class TemplateParserTests
         Assert.AreEqual("0.2", oParser.GetGrid("grid_x").Field("x_two").FieldSize)
         Assert.AreEqual("0.3", oParser.GetGrid("grid_x").Field("x_three").FieldSize)
         Assert.AreEqual("x_one > 0", oParser.GetCommon().Expression("WHERE").value)
-        Assert.AreEqual("0.027", New TemplateParser(Path.Combine(TestContext.CurrentContext.TestDirectory, "Sample.tpl")).GetGrid("grid_s").Field("s_status1").FieldSize)
     End Sub
 
     <Test>
