@@ -875,7 +875,7 @@ public class Win32 {
     public static extern IntPtr SendMessage([InAttribute()] [MarshalAsAttribute(UnmanagedType.SysUInt)] IntPtr hwnd,
                                       [InAttribute()] [MarshalAsAttribute(UnmanagedType.I4)] int wMsg,
                                       [InAttribute()] [MarshalAsAttribute(UnmanagedType.I4)] int wparam,
-                                      [InAttribute()] [MarshalAsAttribute(UnmanagedType.LPTStr)] StringBuilder lparam);
+                                      [InAttribute(), OutAttribute()] [MarshalAsAttribute(UnmanagedType.LPTStr)] StringBuilder lparam);
 
   /// <summary>
   /// CoreDll.dll is the Windows CE system library; it does not exist on desktop Windows, so calling
@@ -1063,6 +1063,7 @@ public class Win32 {
     public System.Drawing.Point p;
   }
 
+  [StructLayout(LayoutKind.Sequential)]
   public class ProcessInfo
   {
     public IntPtr hProcess;
