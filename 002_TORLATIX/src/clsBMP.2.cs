@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.Windows.Forms;
+namespace TORLATIX.Base.MH.CS;
 
 public partial class clsBMP : IDisposable
 {

@@ -3,6 +3,7 @@ using System.Collections;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.Windows.Forms;
+namespace TORLATIX.Base.MH.CS;
 
 public partial class clsBMP : IDisposable
 {

@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Drawing;
 using System.Drawing.Imaging;
+namespace TORLATIX.Base.MH.CS;
 
 public partial class clsBMP: IDisposable
 {

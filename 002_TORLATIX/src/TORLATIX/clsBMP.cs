@@ -3,7 +3,7 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 using System.Windows.Forms;
-namespace TORLATIX
+namespace TORLATIX.Base.MH.CS
 {
     public partial class clsBMP : IDisposable
     {

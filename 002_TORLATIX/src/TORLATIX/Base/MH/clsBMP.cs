@@ -6,7 +6,7 @@ using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
 using System.IO;
 
-namespace TORLATIX.Base.MH
+namespace TORLATIX.Base.MH.CS
 {
     public partial class clsBMP : IDisposable
     {

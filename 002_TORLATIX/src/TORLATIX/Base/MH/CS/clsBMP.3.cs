@@ -3,7 +3,6 @@ namespace TORLATIX.Base.MH.CS {
 
     using System;
     using System.Drawing.Imaging;
-    using TORLATIX.Base.MH.CS.IPP;
     using System.Windows.Forms;
     using System.Drawing.Drawing2D;
 
@@ -436,7 +435,7 @@ namespace TORLATIX.Base.MH.CS {
         #region --- check function ---
         // -------------------------------
 
-        private bool CheckRegion(ref Rectangle region, int chkwidth, int chkheight) {
+        private static bool CheckRegion(ref Rectangle region, int chkwidth, int chkheight) {
             // if region is completly outside image
             if (region.X >= chkwidth || region.Y >= chkheight || region.Width <= 0 || region.Height <= 0
                 || region.X + region.Width <= 0 || region.Y + region.Height <= 0) {
