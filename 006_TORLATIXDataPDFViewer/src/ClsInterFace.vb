@@ -58,6 +58,7 @@ Public Class clsInterFace
         Try
             Dim a As New FrmPDFSelection(Me)
             a.ShowDialog()
+            Return True
         Catch ex As Exception
             Debug.WriteLine(ex.ToString())
         End Try
@@ -163,7 +164,7 @@ Public Class clsInterFace
                 Dim c As Char = Nothing
                 ' The index points to the first character after the opening quote. An empty value
                 ' leaves the result Nothing.
-                Dim i As Integer = scmd.LastIndexOf(sLanguage) + sLanguage.Length
+                Dim i As Integer = scmd.LastIndexOf(sLanguage, StringComparison.OrdinalIgnoreCase) + sLanguage.Length
                 c = scmd.Chars(i)
 
                 While (i <= scmd.Length) And Not c = """"
@@ -173,7 +174,7 @@ Public Class clsInterFace
                 End While
 
                 ' Language files are read from a folder beside the executable.
-                languageReader = New ClsLanguageReader(Application.StartupPath & "\ValvaRiaPDFViewerLng")
+                languageReader = New ClsLanguageReader(System.IO.Path.Combine(Application.StartupPath, "ValvaRiaPDFViewerLng"))
 
                 If languageReader.isAvalaible(sSelectedLanguage) Then
                     ClsLanguageReader.setLanguage(sSelectedLanguage)
@@ -196,7 +197,7 @@ Public Class clsInterFace
         Dim sNewPath As String = Nothing
         If StrContains(scmd, sPath) Then
             Dim c As Char = Nothing
-            Dim i As Integer = scmd.LastIndexOf(sPath) + sPath.Length
+            Dim i As Integer = scmd.LastIndexOf(sPath, StringComparison.OrdinalIgnoreCase) + sPath.Length
             c = scmd.Chars(i)
 
             While (i <= scmd.Length) And Not c = """"

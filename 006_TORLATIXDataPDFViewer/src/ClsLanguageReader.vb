@@ -291,7 +291,7 @@ Public Class ClsLanguageReader
             For Each languagefile As String In languagefiles
                 Dim oLanguage As New ClsLanguageContainer()
                 ' For example, directory "C:\lng" and file "C:\lng\UK.lng" give "UK.lng".
-                oLanguage.culture = languagefile.Replace(directorie & "\", "")
+                oLanguage.culture = languagefile.Replace(directorie & Path.DirectorySeparatorChar, "")
                 ListOflanguges.Add(oLanguage)
 
             Next
@@ -308,7 +308,7 @@ Public Class ClsLanguageReader
     Private Sub readLanguage(ByRef lng As ClsLanguageContainer)
         Dim culture As String = lng.culture
         Dim line As String = ""
-        Dim filename As String = Me.directorie & "\" & lng.fileName
+        Dim filename As String = Path.Combine(Me.directorie, lng.fileName)
 
         ' The caller's loop catches this and shows it.
         If Not File.Exists(filename) Then

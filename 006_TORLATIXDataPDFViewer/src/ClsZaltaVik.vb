@@ -27,7 +27,7 @@ Public Class ClsZaltaVik
 
     Private Sub startApplication(ByVal sCmd As String, ByVal sLanguage As String, ByVal sMediapath As String)
         Try
-            Dim sApplicationpath As String = Application.StartupPath & "\" & m_sDiretory & "\" & m_sApplicationName
+            Dim sApplicationpath As String = Path.Combine(Application.StartupPath, m_sDiretory, m_sApplicationName)
 
             ' When the executable is missing, only a message box appears and nothing is started.
             If File.Exists(sApplicationpath) Then

@@ -38,10 +38,10 @@ Public Class FrmPDFSelection
     End Sub
 
     Private Sub btnAddPDF_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddPDF.Click
-        Dim sMsBxFileAlreadyPresentOverwrite1 As String = ClsLanguageReader.getCurrentLanguage.getField("FrmPDFSelection", "MsboxFileAlreadyPresentOverwrite1")
-        Dim sMsBxFileAlreadyPresentOverwrite2 As String = ClsLanguageReader.getCurrentLanguage.getField("FrmPDFSelection", "MsboxFileAlreadyPresentOverwrite2")
-        Dim sMsBxFileAlreadyPresentOverwrite3 As String = ClsLanguageReader.getCurrentLanguage.getField("FrmPDFSelection", "MsboxFileAlreadyPresentOverwrite3")
-        Dim sMsBxFileCopyEx As String = ClsLanguageReader.getCurrentLanguage.getField("FrmPDFSelection", "MsBxFileCopyEx")
+        Dim sMsBxFileAlreadyPresentOverwrite1 As String = ClsLanguageReader.getCurrentLanguage?.getField("FrmPDFSelection", "MsboxFileAlreadyPresentOverwrite1")
+        Dim sMsBxFileAlreadyPresentOverwrite2 As String = ClsLanguageReader.getCurrentLanguage?.getField("FrmPDFSelection", "MsboxFileAlreadyPresentOverwrite2")
+        Dim sMsBxFileAlreadyPresentOverwrite3 As String = ClsLanguageReader.getCurrentLanguage?.getField("FrmPDFSelection", "MsboxFileAlreadyPresentOverwrite3")
+        Dim sMsBxFileCopyEx As String = ClsLanguageReader.getCurrentLanguage?.getField("FrmPDFSelection", "MsBxFileCopyEx")
 
         If OpenFileDialogPDF.ShowDialog = Windows.Forms.DialogResult.OK Then
             Dim objDirectory As New System.IO.DirectoryInfo(objInterface.PDFPath)
@@ -49,7 +49,7 @@ Public Class FrmPDFSelection
             ' and stored back into objInterface.PDFPath, e.g. C:\Proj becomes C:\Proj\PDF. Later
             ' clicks then find the name PDF and keep the path.
             If Not objDirectory.Name.ToUpper.Equals("PDF") Then
-                Dim dir As String = objDirectory.FullName + "\PDF"
+                Dim dir As String = System.IO.Path.Combine(objDirectory.FullName, "PDF")
                 If Not System.IO.Directory.Exists(dir) Then
                     System.IO.Directory.CreateDirectory(dir)
                 End If
@@ -64,7 +64,7 @@ Public Class FrmPDFSelection
 
                     objFile = New System.IO.FileInfo(sFileName)
 
-                    sDestFilename = objInterface.PDFPath & "\" & objFile.Name
+                    sDestFilename = System.IO.Path.Combine(objInterface.PDFPath, objFile.Name)
                     ' AllDialogs lets the shell show progress and ask about overwriting an
                     ' existing file. DoNothing means a cancel by the user does not raise an
                     ' exception.
