@@ -8,7 +8,6 @@ Imports System.Runtime.InteropServices
 ''' any of them breaks COM clients registered against the old ones.
 ''' </summary>
 <ComClass("BA0ED7BC-0AC6-4a6b-B8E7-4AC8F2F7F377", "497F31EA-E0E1-4b25-8DCD-DAD76BAC3400", "D805C2DB-01D4-4c84-893C-24F30E0012A8")> _
-<Guid("BA0ED7BC-0AC6-4a6b-B8E7-4AC8F2F7F377")> _
 Public Class clsInterFace
     Implements IDisposable
 
@@ -37,11 +36,14 @@ Public Class clsInterFace
 
     Dim frmMain As Windows.frmMain
     Dim objPathFinder As clsPathFinder
+    ' Reads the language files (<CODE>_ValvaRiaViewer.lng) once per process, from a folder beside the program.
+    Private Shared objLanguageReader As clsLanguageReader
 
     Public Sub New()
         'Cree l'objet
         Try
             objPathFinder = New clsPathFinder
+            If objLanguageReader Is Nothing Then objLanguageReader = New clsLanguageReader(System.IO.Path.Combine(Application.StartupPath, "PelreLorLng"))
         Catch ex As Exception
             Throw ex
         End Try

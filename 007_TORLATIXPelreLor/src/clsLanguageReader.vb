@@ -202,10 +202,10 @@ Friend Class clsLanguageReader
             res = Directory.GetFiles(Me.directorie)
             For Each path As String In res
                 lng = New clsLanguagesContainer
-                ' GetFiles returns the folder as passed plus "\" plus the file name. For example,
-                ' "C:\Lng\UK_ValvaRiaViewer.lng" becomes "UK_ValvaRiaViewer.lng". A folder passed
-                ' with a trailing "\" is not stripped.
-                lng.culture = path.Replace(Me.directorie & "\", "")
+                ' GetFiles returns the folder as passed plus the separator plus the file name. For
+                ' example, "C:\Lng\UK_ValvaRiaViewer.lng" becomes "UK_ValvaRiaViewer.lng". A folder
+                ' passed with a trailing separator is not stripped.
+                lng.culture = path.Replace(Me.directorie & IO.Path.DirectorySeparatorChar, "")
                 ListOflanguges.Add(lng)
             Next
         Catch ex As Exception
@@ -216,7 +216,7 @@ Friend Class clsLanguageReader
         Dim theClass As String = lng.culture
         Dim lngPath As String
         Dim line As String = ""
-        lngPath = directorie + "\" + lng.fileName
+        lngPath = Path.Combine(directorie, lng.fileName)
 
         If Not File.Exists(lngPath) Then
             Dim ex As New FileNotFoundException("Wrong path ! language file not found ! ")

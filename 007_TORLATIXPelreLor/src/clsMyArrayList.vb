@@ -80,10 +80,10 @@ Friend Class clsMyArrayList
     End Property
 
     ''' <summary>
-    ''' Sorting compares strings, so "10" sorts before "9".
+    ''' Sorting compares the entries as numbers, so "9" sorts before "10".
     ''' </summary>
     Public Sub Sort()
-        container.Sort()
+        container.Sort(System.Collections.Generic.Comparer(Of String).Create(Function(a, b) CInt(a).CompareTo(CInt(b))))
     End Sub
 
     Public Sub MoveOn(ByVal ivalToSearch As Integer)

@@ -9,15 +9,15 @@ Friend Class clsPathFinder
     ' usefull sub path to be used when calling some other external function
     Public ReadOnly Property AbsoluteCurrentInsepction() As String
         Get
-            ' Joins the parts with "\" exactly as stored, so each folder property should hold a
-            ' bare name. A part never set joins as an empty string.
-            Return sProjectPath & "\" & sJointExplorerFolderName & "\" & sSectionFolder & "\" & sInspectionFolder
+            ' Joins the parts with the directory separator exactly as stored, so each folder property
+            ' should hold a bare name. A part never set joins as an empty string.
+            Return sProjectPath & System.IO.Path.DirectorySeparatorChar & sJointExplorerFolderName & System.IO.Path.DirectorySeparatorChar & sSectionFolder & System.IO.Path.DirectorySeparatorChar & sInspectionFolder
         End Get
     End Property
     ' usefull sub path to be used when calling some other external function
     Public ReadOnly Property AbsoluteCurrentObservationFolder() As String
         Get
-            Return sProjectPath & "\" & sJointExplorerFolderName & "\" & sSectionFolder & "\" & sInspectionFolder & "\" & sObservationFolder
+            Return sProjectPath & System.IO.Path.DirectorySeparatorChar & sJointExplorerFolderName & System.IO.Path.DirectorySeparatorChar & sSectionFolder & System.IO.Path.DirectorySeparatorChar & sInspectionFolder & System.IO.Path.DirectorySeparatorChar & sObservationFolder
         End Get
     End Property
 
@@ -27,7 +27,7 @@ Friend Class clsPathFinder
     ''' </summary>
     Public ReadOnly Property AbsoluteObservationFolders() As String
         Get
-            Return sProjectPath & "\" & sJointExplorerFolderName & "\" & sSectionFolder & "\" & sInspectionFolder
+            Return sProjectPath & System.IO.Path.DirectorySeparatorChar & sJointExplorerFolderName & System.IO.Path.DirectorySeparatorChar & sSectionFolder & System.IO.Path.DirectorySeparatorChar & sInspectionFolder
         End Get
     End Property
 
@@ -98,22 +98,22 @@ Friend Class clsPathFinder
         End If
         ' This literal must stay equal to sJointExplorerFolderName, or this check and the Absolute
         ' paths point at different folders.
-        sPath = sPath & "\JointExplorer"
+        sPath = sPath & System.IO.Path.DirectorySeparatorChar & "JointExplorer"
         If Not System.IO.Directory.Exists(sPath) Then
             sErr = sErr & " JointExplorer folder doesn't exist " & vbCrLf
         End If
 
-        sPath = sPath & "\" & sSectionFolder
+        sPath = sPath & System.IO.Path.DirectorySeparatorChar & sSectionFolder
         If Not System.IO.Directory.Exists(sPath) Then
             sErr = sErr & " The following section folder doesn't exist " & sPath & vbCrLf
         End If
 
-        sPath = sPath & "\" & sInspectionFolder
+        sPath = sPath & System.IO.Path.DirectorySeparatorChar & sInspectionFolder
         If Not System.IO.Directory.Exists(sPath) Then
             sErr = sErr & " The following inspection folder doesn't exist " & sPath & vbCrLf
         End If
 
-        sPath = sPath & "\" & sObservationFolder
+        sPath = sPath & System.IO.Path.DirectorySeparatorChar & sObservationFolder
         If Not System.IO.Directory.Exists(sPath) Then
             sErr = sErr & " The following observation folder doesn't exist " & sPath & vbCrLf
         End If

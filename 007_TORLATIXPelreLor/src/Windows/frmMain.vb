@@ -103,8 +103,13 @@ Namespace Windows
                 Panel.AutoScrollPosition = p
             End If
         End Sub
+        'Sets the drag start that MouseMove and MouseWheel pan by
+        Private Sub ptrBoxJointPhotos_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+            StartPoint = New Point(e.X, e.Y)
+            ptrBoxJointPhotos.Cursor = System.Windows.Forms.Cursors.Hand
+        End Sub
         Private Sub ptrBoxJointPhotos_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ptrBoxJointPhotos.MouseUp
-            ptrBoxJointPhotos.Cursor = Windows.Forms.Cursors.Arrow
+            ptrBoxJointPhotos.Cursor = System.Windows.Forms.Cursors.Arrow
         End Sub
         'method to set the paths to the files of photo statistics and video
         Friend Sub SetPaths(ByVal objPathFinder As clsPathFinder, ByVal objInterface As clsInterFace)
@@ -138,9 +143,6 @@ Namespace Windows
 
         Private Sub setPhoto(ByVal sPath As String)
             If System.IO.File.Exists(sPath) Then
-                ' FitImageToNormalSize does nothing without an image, so this reset to 100% runs
-                ' on the old photo. The toolbar handler refits once the new one is loaded.
-                FitImageToNormalSize()
                 ' Image.FromFile keeps the file locked until the image is disposed, so the old
                 ' photo is released before the next one is loaded.
                 If Not ptrBoxJointPhotos.Image Is Nothing Then
@@ -148,7 +150,13 @@ Namespace Windows
 
                     ptrBoxJointPhotos.Image = Nothing
                 End If
-                ptrBoxJointPhotos.Image = Image.FromFile(sPath, True)
+                ' Shown as a 32-bit copy: under Mono, libgdiplus corrupts its memory when a 24-bit
+                ' photo that has been drawn is rotated.
+                Using oPhoto As Image = Image.FromFile(sPath, True)
+                    ptrBoxJointPhotos.Image = New Bitmap(oPhoto)
+                End Using
+                ' The new photo is shown at 100%.
+                FitImageToNormalSize()
             Else
                 MessageBox.Show("Image file not found", "PelreLor", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
