@@ -56,6 +56,7 @@ Public Class clsInterFace
     ''' </summary>
     Public Function ShowWindow() As Boolean
         Try
+            If bReadOnlyMode Then CurrentApplicationType = ApplicationType.MultiPdfViewerReadonly
             Dim a As New FrmPDFSelection(Me)
             a.ShowDialog()
             Return True
