@@ -7,17 +7,18 @@ Public Class dlgHelp
 
     Public Sub New()
         Me.Text = "ValvaRiaViewer Search Tool - Help"
-        Me.ClientSize = New System.Drawing.Size(520, 330)
+        Me.ClientSize = New System.Drawing.Size(600, 330)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         txtHelp.Multiline = True
         txtHelp.ReadOnly = True
+        txtHelp.WordWrap = False
         txtHelp.TabStop = False
         txtHelp.Font = New System.Drawing.Font("Courier New", 8.25!)
         txtHelp.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
-        txtHelp.SetBounds(8, 8, 504, 280)
+        txtHelp.SetBounds(8, 8, 584, 280)
         txtHelp.Text = String.Join(vbCrLf, New String() { _
             "Searches table S_T of every *.mdb in each DB folder below the project paths", _
             "(*_viewer.mdb first) and shows the first record found in ValvaRiaViewer.", _
@@ -37,7 +38,7 @@ Public Class dlgHelp
             "                                  other names for the DB fields"})
         btnOK.Text = "OK"
         btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
-        btnOK.SetBounds(437, 298, 75, 23)
+        btnOK.SetBounds(517, 298, 75, 23)
         Me.AcceptButton = btnOK
         Me.Controls.Add(txtHelp)
         Me.Controls.Add(btnOK)
