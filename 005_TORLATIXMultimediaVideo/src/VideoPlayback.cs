@@ -455,7 +455,7 @@ namespace TORLATIX.Multimedia.Video
 			string sPathFile;
             
 			sPathFile = System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase; 
-			sPathFile = sPathFile.Replace("file:///","");
+			sPathFile = new Uri(sPathFile).LocalPath;
 
 			return sPathFile;
 		}

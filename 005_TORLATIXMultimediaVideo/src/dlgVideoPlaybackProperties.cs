@@ -909,14 +909,14 @@ namespace TORLATIX.Multimedia.Video
 		}
 		
 		/// <summary>
-		/// While the graph is paused or disconnected, this sets the stream position to its current
+		/// While the graph is paused or stopped, this sets the stream position to its current
 		/// value, so the picture is refreshed with changed image settings. A running graph is left
 		/// alone.
 		/// </summary>
 		private void RefreshIfPaused()
 		{
 			VideoPlayback.eVPGraphState eState = (VideoPlayback.eVPGraphState)m_oPlayer.GetValue(VideoPlayback.eVPFuncID.GetLGraphState);
-			if (eState == VideoPlayback.eVPGraphState.PAUSED || eState == VideoPlayback.eVPGraphState.DISCONNECTED)
+			if (eState == VideoPlayback.eVPGraphState.PAUSED || eState == VideoPlayback.eVPGraphState.STOPPED)
 			{
 				m_oPlayer.SetValue(VideoPlayback.eVPFuncID.SetDStreamPos, m_oPlayer.GetValue(VideoPlayback.eVPFuncID.GetDStreamPos));
 			}				

@@ -3,19 +3,19 @@ using System.Security;
 
 internal static partial class Module
 {
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+	[System.Runtime.InteropServices.DllImport("kernel32")]
 	[SuppressUnmanagedCodeSecurity]
 	public static extern unsafe void EnterCriticalSection(_RTL_CRITICAL_SECTION* criticalSection);
 
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+	[System.Runtime.InteropServices.DllImport("kernel32")]
 	[SuppressUnmanagedCodeSecurity]
 	public static extern unsafe void LeaveCriticalSection(_RTL_CRITICAL_SECTION* criticalSection);
 
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+	[System.Runtime.InteropServices.DllImport("msvcrt", EntryPoint = "free")]
 	[SuppressUnmanagedCodeSecurity]
 	public static extern unsafe void delete(void* pointer);
 
-	[MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
+	[System.Runtime.InteropServices.DllImport("kernel32")]
 	[SuppressUnmanagedCodeSecurity]
 	public static extern unsafe int CloseHandle(void* handle);
 

@@ -3,6 +3,7 @@
 using System;
 using System.Threading;
 using System.Collections;
+using System.Runtime.InteropServices;
 
 #endregion
 
@@ -12,6 +13,48 @@ namespace Garleza
 	{
 		public virtual event ModuleNotifyEventHandler ModuleNotify;
 		public delegate void ModuleNotifyEventHandler(ArrayList guids, ArrayList values);
+
+		/// <summary>
+		/// Makes the native callback for the engine and starts the worker thread, which raises
+		/// ModuleNotify with the notifications gathered since it last woke.
+		/// </summary>
+		public unsafe ModuleCallbackNotify()
+		{
+			m_pModuleCallback = (ModuleCallback*)Marshal.AllocHGlobal(sizeof(ModuleCallback));
+			Module.ModuleCallbackConstructor(m_pModuleCallback, this);
+			m_hCallbackEvent = Module.CreateEventW(null, 0, 0, null);
+			workerThread = new Thread(ThreadProc);
+			workerThread.IsBackground = true;
+			workerThread.Start();
+		}
+
+		/// <summary>
+		/// Queues one notification; called on the engine's thread.
+		/// </summary>
+		internal unsafe void Post(Guid guid, object value)
+		{
+			Module.ModuleCallbackLock(m_pModuleCallback);
+			m_Guids.Add(guid);
+			m_Values.Add(value);
+			Module.ModuleCallbackUnlock(m_pModuleCallback);
+			Module.SetEvent(m_hCallbackEvent);
+		}
+
+		private unsafe void ThreadProc()
+		{
+			while (!bStopThreadProc)
+			{
+				if (Module.WaitForSingleObject(m_hCallbackEvent, 100) != 0)
+					continue;
+				Module.ModuleCallbackLock(m_pModuleCallback);
+				ArrayList guids = m_Guids, values = m_Values;
+				m_Guids = new ArrayList();
+				m_Values = new ArrayList();
+				Module.ModuleCallbackUnlock(m_pModuleCallback);
+				if (ModuleNotify != null && guids.Count > 0)
+					ModuleNotify(guids, values);
+			}
+		}
 
 		public virtual unsafe void Dispose()
 		{
@@ -59,5 +102,7 @@ namespace Garleza
 		private unsafe void* m_hCallbackEvent;
 		private bool bDisposed;
 		private bool bStopThreadProc;
+		private ArrayList m_Guids = new ArrayList();
+		private ArrayList m_Values = new ArrayList();
 	}
 }
