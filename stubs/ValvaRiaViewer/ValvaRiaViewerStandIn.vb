@@ -28,10 +28,13 @@ Public Class ValvaRiaViewerStandIn
         ms_form = New Form With {.Text = "ValvaRiaViewer (stand-in)", .Width = 640, .Height = 240}
         ms_text = New TextBox With {.Multiline = True, .ReadOnly = True, .Dock = DockStyle.Fill}
         ms_form.Controls.Add(ms_text)
-        Dim props As New Hashtable From {{"portName", "ValvaRiaViewer"}, {"name", "ValvaRiaViewer"}}
-        ChannelServices.RegisterChannel(New IpcServerChannel(props, Nothing), False)
-        RemotingConfiguration.RegisterWellKnownServiceType(GetType(ValvaRiaViewerStandIn), "Command.rem", WellKnownObjectMode.Singleton)
-        AddHandler ms_form.Shown, Sub() Report("Started: " & String.Join(" ", args))
+        ' Serves requests once the window is there to show them.
+        AddHandler ms_form.Shown, Sub()
+                                      Dim props As New Hashtable From {{"portName", "ValvaRiaViewer"}, {"name", "ValvaRiaViewer"}}
+                                      ChannelServices.RegisterChannel(New IpcServerChannel(props, Nothing), False)
+                                      RemotingConfiguration.RegisterWellKnownServiceType(GetType(ValvaRiaViewerStandIn), "Command.rem", WellKnownObjectMode.Singleton)
+                                      Report("Started: " & String.Join(" ", args))
+                                  End Sub
         Application.Run(ms_form)
     End Sub
 End Class
