@@ -2,7 +2,7 @@
  * CloseHandle). The receiving program, the debug monitor, is not here: each message written to a slot is
  * appended, in the form the monitor shows it, to the text file ${TMPDIR:-/tmp}/NAME.log. Text messages
  * (command 0: command, 0, indent, 0, text) become one line indented by the given count; the other
- * commands (1 clear, 2 watch value, ...) a line naming them. CloseHandle closes only handles made here. */
+ * commands (1 clear, 2 watch value, ...) a line naming them. CloseHandle closes the slots made here and the events of engine.c (an eventfd is its own handle). */
 #define _GNU_SOURCE
 #include <stdio.h>
 #include <stdlib.h>
@@ -10,6 +10,7 @@
 #include <strings.h>
 #include <stdint.h>
 #include <pthread.h>
+#include <unistd.h>
 
 #define MAX_SLOTS 64
 static char *slots[MAX_SLOTS];   /* an open handle is the address of its slot entry: the log file's path */
@@ -67,6 +68,13 @@ int CloseHandle(void *h)
         free(*(char **)h);
         *(char **)h = NULL;
         ok = 1;
+    } else {
+        char link[64], target[32];
+        ssize_t n;
+        snprintf(link, sizeof link, "/proc/self/fd/%ld", (long)(intptr_t)h);
+        n = readlink(link, target, sizeof target - 1);
+        if (n > 0 && (target[n] = 0, !strcmp(target, "anon_inode:[eventfd]")))
+            ok = close((int)(intptr_t)h) == 0;
     }
     pthread_mutex_unlock(&slot_lock);
     return ok;
