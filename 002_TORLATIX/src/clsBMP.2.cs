@@ -33,12 +33,12 @@ public partial class clsBMP : IDisposable
                             -m_bytePerPixel         , 0       , m_bytePerPixel          ,
                             -m_bytePerPixel - m_stride, -m_stride, m_bytePerPixel - m_stride };
 
-            BitmapData Datap = m_bitmap.LockBits(region, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
+            BitmapData Datap = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
 
             // Starts one pixel in from the locked corner so every neighbour offset in arr stays
             // inside the locked buffer.
             int offset = startX * m_stride + startY * m_bytePerPixel;
-            byte* ptr = (byte*)Datap.Scan0.ToPointer();
+            byte* ptr = (byte*)Datap.Scan0.ToPointer() + region.Y * m_stride + region.X * m_bytePerPixel;
 
             for (i = startX; i < endX; ++i)
             {
@@ -530,7 +530,8 @@ public partial class clsBMP : IDisposable
                             max = max_tmp;
                         }
                     }
-                    // Keeps only the low byte of the running maximum.
+                    // Takes the element value added above off again and keeps the low byte.
+                    max -= 0xff;
                     max &= 0xff;
                     // Results go to buf, not ptr, so later pixels still read the original
                     // neighbourhood.

@@ -1199,9 +1199,10 @@ public partial class clsBMP : IDisposable
 
                                     sPos = 0;
 
+                                    // Buffer row absy holds the window row yBufferPos rows above it.
                                     for (absy = 0; absy < filterMask; absy++)
                                     {
-                                        nOffset = filterOffset + cache[xPos, absy];
+                                        nOffset = filterOffset + cache[xPos, (absy - yBufferPos + filterMask) % filterMask];
                                         buffer1[nY] = rgb[nOffset];
                                         buffer2[nY] = rgb[nOffset + 1];
                                         values[nY] = rgb[nOffset + 2];
@@ -1245,11 +1246,13 @@ public partial class clsBMP : IDisposable
                             // window.
                             if (y < regionHeight - 1)
                             {
-                                nY = yBufferPos;
+                                // Buffer column absx holds the window column that is the column
+                                // ring's turn (xBufferPos, one more while moving left) to its left.
+                                nY = yBufferPos * filterMask;
 
                                 for (absx = 0; absx < filterMask; absx++)
                                 {
-                                    nOffset = filterOffset + cache[absx, maxbufferPos];
+                                    nOffset = filterOffset + cache[(absx - (isRight ? xBufferPos : xBufferPos + 1) + filterMask) % filterMask, maxbufferPos];
                                     buffer1[nY] = rgb[nOffset];
                                     buffer2[nY] = rgb[nOffset + 1];
                                     values[nY] = rgb[nOffset + 2];

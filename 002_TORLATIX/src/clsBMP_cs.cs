@@ -228,7 +228,7 @@ public partial class clsBMP: IDisposable
 
         if (CheckRegion(ref region, m_width, m_height))
         {
-            BitmapData bd = m_bitmap.LockBits(region, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
+            BitmapData bd = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
 
             // A turn replaces the corner with a diagonal. The first step in a new direction adds
             // sqrt(2) - 1 (about 0.414) instead of 1, and the step after it adds a full 1 again.

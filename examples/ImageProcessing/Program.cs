@@ -65,8 +65,8 @@ static class Program
                 break;
             case "waterline": Console.WriteLine("water line at {0}% of the height", img.FindWaterLine()); break;
             case "stitch":
-                // Joins the left and right halves again, overlapping by a quarter of the width.
-                result = new clsBMP(img, new Rectangle(0, 0, img.width * 3 / 4, img.height), img, new Rectangle(img.width / 4, 0, img.width * 3 / 4, img.height));
+                // Joins the left half and the right half of a copy again.
+                result = new clsBMP(img, new Rectangle(0, 0, img.width / 2, img.height), new clsBMP(img), new Rectangle(img.width / 2, 0, img.width / 2, img.height));
                 break;
             default: Console.WriteLine("unknown operation " + args[0]); return;
         }

@@ -18,8 +18,8 @@ namespace TORLATIX.Base.MH.CS
                 int x, y, p;
                 int w = region.Width;
                 int h = region.Height;
-                // Only the region is locked, so Scan0 points at the region's top-left pixel and
-                // the offsets start at 0.
+                // Only the region is locked, so Scan0 points at the region's top-left pixel, the
+                // offsets start at 0 and rows are the locked data's stride apart.
                 BitmapData data = m_bitmap.LockBits(region, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
                 int o = 0;
                 Byte* ptr = (byte*)(void*)data.Scan0;
@@ -37,7 +37,7 @@ namespace TORLATIX.Base.MH.CS
                         // keeps its value.
                         p += m_bytePerPixel;
                     }
-                    o += m_stride;
+                    o += data.Stride;
                 }
                 m_bitmap.UnlockBits(data);
             }
@@ -232,12 +232,11 @@ namespace TORLATIX.Base.MH.CS
                     q = o;
                     for (x = xmin; x < ymax; x++)
                     {
-                        // The pointer advances three bytes per pixel whatever the pixel size.
                         col[0] += p[q]; q++;
                         col[1] += p[q]; q++;
-                        col[2] += p[q]; q++;
+                        col[2] += p[q]; q += m_bytePerPixel - 2;
                     }
-                    o += m_stride;
+                    o += data.Stride;
                 }
                 m_bitmap.UnlockBits(data);
 
@@ -403,9 +402,9 @@ namespace TORLATIX.Base.MH.CS
             }
 
             BitmapData tdata = template.bitmap.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.ReadWrite, template.bitmap.PixelFormat);
-            BitmapData data = m_bitmap.LockBits(searcharea, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
+            BitmapData data = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
 
-            byte* ptr = (byte*)(void*)data.Scan0;
+            byte* ptr = (byte*)(void*)data.Scan0 + searcharea.Y * m_stride + searcharea.X * m_bytePerPixel;
             byte* temptr = (byte*)(void*)tdata.Scan0;
 
             // template mean
@@ -708,10 +707,13 @@ namespace TORLATIX.Base.MH.CS
         {
             m_bitmap.RotateFlip(type);
             // A 90 or 270 degree rotation swaps the width and height, so both are re-read from the
-            // bitmap.
+            // bitmap, and the stride with them.
             m_height = m_bitmap.Height;
             m_width = m_bitmap.Width;
             m_aspectratio = (float)m_width / (float)m_height;
+            BitmapData data = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadOnly, m_bitmap.PixelFormat);
+            m_stride = data.Stride;
+            m_bitmap.UnlockBits(data);
         }
 
         // Save the bitmap as jpeg to file
@@ -762,7 +764,7 @@ namespace TORLATIX.Base.MH.CS
             ImageCodecInfo[] encoders;
             encoders = ImageCodecInfo.GetImageEncoders();
             // Returns the first encoder whose MIME type matches exactly.
-            for (j = 0; j <= encoders.Length; j++)
+            for (j = 0; j < encoders.Length; j++)
             {
                 if (encoders[j].MimeType == mimeType) return encoders[j];
             }

@@ -114,14 +114,13 @@ namespace TORLATIX.Base.MH.CS
                     white[index] = (index - pixel) * m_stride;
                 }
 
-                // Scan0 of a locked sub-region points at the region's top-left pixel, but rows are
-                // still m_stride bytes apart. The offsets below therefore count from the region
-                // origin.
-                BitmapData bitmapdata = m_bitmap.LockBits(region, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
+                // The whole image is locked and scan0 is moved to the region's top-left pixel, so rows
+                // are m_stride bytes apart and the offsets below count from the region origin.
+                BitmapData bitmapdata = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
                 int rowStart = startRow * m_stride + startColumn * m_bytePerPixel;
                 unsafe
                 {
-                    byte* scan0 = (byte*)bitmapdata.Scan0.ToPointer();
+                    byte* scan0 = (byte*)bitmapdata.Scan0.ToPointer() + region.Y * m_stride + region.X * m_bytePerPixel;
                     for (iY = startRow; iY < endRow; iY++)
                     {
 
@@ -208,9 +207,9 @@ namespace TORLATIX.Base.MH.CS
             int yEnd = m_height - 2;
 
             // The angle range is clamped so that angleBegin is 0..179 and angleEnd is at least
-            // angleBegin and at most 180.
+            // angleBegin and at most 179, the last entry of the sin and cos tables.
             int angleBegin = clsMath.Clamp(startangle, 0, maxAngle - 1);
-            int angleEnd = clsMath.Clamp(endangle, angleBegin, maxAngle);
+            int angleEnd = clsMath.Clamp(endangle, angleBegin, maxAngle - 1);
             // Accumulator counts are ushort, so one cell holds at most 65535 votes.
             ushort[,] parmSpace = new ushort[maxAngle, maxRho];
 

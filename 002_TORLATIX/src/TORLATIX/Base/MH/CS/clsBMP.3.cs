@@ -89,8 +89,8 @@ namespace TORLATIX.Base.MH.CS {
 
                     // Rows of the inputs are stepped by the stride of each source image, so the
                     // two inputs may have different row padding.
-                    int inleftStride = imageleft.stride;
-                    int inrightStride = imageright.stride;
+                    int inleftStride = inputleft.Stride;
+                    int inrightStride = inputright.Stride;
                     int outStride = m_stride;
 
                     // Each output row is filled from the same row index of both regions. The
@@ -996,11 +996,11 @@ namespace TORLATIX.Base.MH.CS {
             // imageRightOverlap columns just before it.
             offsetBegin = actualwidth + imageRightWidth - overlap;
 
-            // Only the overlap band is locked. Scan0 is its first pixel and rows are still
-            // m_stride apart. The band must lie inside this bitmap, and m_height rows are locked
-            // while imageRightHeight rows are processed.
+            // The whole image is locked and leftRGB starts at the overlap band's first pixel, so
+            // rows are m_stride apart. The band must lie inside this bitmap, and imageRightHeight
+            // rows are processed.
             BitmapData leftData = m_bitmap.LockBits(
-                new Rectangle(offsetBegin - imageRightOverlap, 0, imageRightOverlap, m_height),
+                new Rectangle(0, 0, m_width, m_height),
                 ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
 
             BitmapData rightData = imageright.bitmap.LockBits(
@@ -1041,7 +1041,7 @@ namespace TORLATIX.Base.MH.CS {
 
 
             //work with pointers
-            leftRGB = (byte*)(void*)leftData.Scan0;
+            leftRGB = (byte*)(void*)leftData.Scan0 + (offsetBegin - imageRightOverlap) * m_bytePerPixel;
             rightRGB = (byte*)(void*)rightData.Scan0;
             int leftRedOld, leftGreenOld, leftBlueOld;
             int rightRedNew, rightGreenNew, rightBlueNew;
@@ -1314,8 +1314,8 @@ namespace TORLATIX.Base.MH.CS {
                         }
                         // Each cursor steps by its own stride, so the two bitmaps may differ in
                         // width and padding.
-                        outoffset += m_stride;
-                        inoffset += srcStride;
+                        outoffset += output.Stride;
+                        inoffset += inimage.Stride;
                     }
                 }
                 srcImage.bitmap.UnlockBits(inimage);

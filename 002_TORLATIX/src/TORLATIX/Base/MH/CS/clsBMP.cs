@@ -77,9 +77,9 @@ namespace TORLATIX.Base.MH.CS
           for (int x = 0, posx = basex; x < divoffset; x++, posx += m_bytePerPixel)
             basecord[x, index] = posx;
 
-        // Scan0 is the region's top-left corner, so every offset below is relative to the region.
-        // The row pitch used is still m_stride.
-        BitmapData srcData = m_bitmap.LockBits(region, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
+        // The whole image is locked and SrcPointer starts at the region's top-left corner, so every
+        // offset below is relative to the region and rows are m_stride apart.
+        BitmapData srcData = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
 
         // The cursor starts on the first pixel that has a full window inside the region.
         int cursor = offsety * m_stride + offsetx * m_bytePerPixel;
@@ -92,7 +92,7 @@ namespace TORLATIX.Base.MH.CS
         int medG;
         int medB;
 
-        byte* SrcPointer = (byte*)srcData.Scan0.ToPointer();
+        byte* SrcPointer = (byte*)srcData.Scan0.ToPointer() + region.Y * m_stride + region.X * m_bytePerPixel;
 
         // Seeds the window with the first full neighbourhood. The arrays are filled row by row, so
         // entry y*divoffset+x holds cell (x, y).
@@ -152,9 +152,10 @@ namespace TORLATIX.Base.MH.CS
                 if (curoffset >= divoffset)
                   curoffset = 0;
 
+                // Ring row slot rows holds the window row that is curpointer rows above it.
                 for (int rows = 0; rows < divoffset; rows++)
                 {
-                  int index2 = cursor + basecord[edgecol, rows];
+                  int index2 = cursor + basecord[edgecol, (rows - curpointer + divoffset) % divoffset];
 
                   cordR[newoffset] = SrcPointer[index2];
                   cordG[newoffset] = SrcPointer[index2 + 1];
@@ -193,10 +194,12 @@ namespace TORLATIX.Base.MH.CS
             // entering bottom row. curpointer then advances and wraps within 0..diameter.
             if (y < (sy - 1))
             {
-              newoffset = curpointer;
+              // Ring column slot cols holds the window column that is the column ring's turn
+              // (curoffset, one more while moving left) to its left.
+              newoffset = curpointer * divoffset;
               for (int cols = 0; cols < divoffset; cols++)
               {
-                int index2 = cursor + basecord[cols, filterdiameter];
+                int index2 = cursor + basecord[(cols - (doend ? curoffset : curoffset + 1) + divoffset) % divoffset, filterdiameter];
 
                 cordR[newoffset] = SrcPointer[index2];
                 cordG[newoffset] = SrcPointer[index2 + 1];
@@ -485,7 +488,7 @@ namespace TORLATIX.Base.MH.CS
 
 					  k0 += m_bytePerPixel;
 				  }
-				  rest +=m_stride;
+				  rest +=bmpData.Stride;
 			  }
 
 			  m_bitmap.UnlockBits( bmpData );
@@ -772,11 +775,11 @@ namespace TORLATIX.Base.MH.CS
           }
         }
 
-        BitmapData srcData = m_bitmap.LockBits(region, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
+        BitmapData srcData = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
 
         int cursor = offsety * m_stride + offsetx * m_bytePerPixel;
 
-        byte* SrcPointer = (byte*)srcData.Scan0.ToPointer();
+        byte* SrcPointer = (byte*)srcData.Scan0.ToPointer() + region.Y * m_stride + region.X * m_bytePerPixel;
 
         for (y = offsety; y < sy; y++)
         {
@@ -1249,7 +1252,7 @@ namespace TORLATIX.Base.MH.CS
 
             k2 += m_bytePerPixel;
           }
-				  k3 +=m_stride;
+				  k3 +=bmpData.Stride;
 			  }
 
 			  m_bitmap.UnlockBits( bmpData );
