@@ -811,7 +811,7 @@ namespace TORLATIX.Multimedia.Video
                     Marshal.PtrToStructure(ptrBMI, BMI);
                     // The pixel data starts directly after the BitmapInfoHeader in the returned
                     // block.
-                    IntPtr BitmapPointer = (IntPtr)(ptrBMI.ToInt32() + Marshal.SizeOf(typeof(BitmapInfoHeader)));
+                    IntPtr BitmapPointer = (IntPtr)(ptrBMI.ToInt64() + Marshal.SizeOf(typeof(BitmapInfoHeader)));
                     // Example: 32 bits at 640 pixels wide gives 4 x 640 = 2560 bytes per row.
                     int stride = (BMI.BitCount / 8) * BMI.Width;
 
@@ -1685,8 +1685,8 @@ namespace TORLATIX.Multimedia.Video
             if (g == MediaSubType.AYUV) return "MediaSubType.AYUV";
             if (g == MediaSubType.CFCC) return "MediaSubType.CFCC";
             if (g == MediaSubType.CLJR) return "MediaSubType.CLJR";
-            if (g == MediaSubType.CLPL) return "MediaSubType.";
-            if (g == MediaSubType.CPLA) return "MediaSubType.CLPL";
+            if (g == MediaSubType.CLPL) return "MediaSubType.CLPL";
+            if (g == MediaSubType.CPLA) return "MediaSubType.CPLA";
             if (g == MediaSubType.Data708_608) return "MediaSubType.Data708_608";
             if (g == MediaSubType.DOLBY_AC3_SPDIF) return "MediaSubType.DOLBY_AC3_SPDIF";
             if (g == MediaSubType.DolbyAC3) return "MediaSubType.DolbyAC3";
@@ -1721,7 +1721,7 @@ namespace TORLATIX.Multimedia.Video
             if (g == MediaSubType.MPEG1Audio) return "MediaSubType.MPEG1Audio";
             if (g == MediaSubType.MPEG1AudioPayload) return "MediaSubType.MPEG1AudioPayload";
             if (g == MediaSubType.MPEG1Packet) return "MediaSubType.MPEG1Packet";
-            if (g == MediaSubType.MPEG1Payload) return "MediaSubType.";
+            if (g == MediaSubType.MPEG1Payload) return "MediaSubType.MPEG1Payload";
             if (g == MediaSubType.MPEG1System) return "MediaSubType.MPEG1System";
             if (g == MediaSubType.MPEG1SystemStream) return "MediaSubType.MPEG1SystemStream";
             if (g == MediaSubType.MPEG1Video) return "MediaSubType.MPEG1Video";
@@ -1808,7 +1808,7 @@ namespace TORLATIX.Multimedia.Video
             if (g == MediaType.Null) return "MediaType.Null";
             if (g == MediaType.ScriptCommand) return "MediaType.ScriptCommand";
             if (g == MediaType.Stream) return "MediaType.Stream";
-            if (g == MediaType.Text) return "MediaType.";
+            if (g == MediaType.Text) return "MediaType.Text";
             if (g == MediaType.Timecode) return "MediaType.Timecode";
             if (g == MediaType.URLStream) return "MediaType.URLStream";
             if (g == MediaType.VBI) return "MediaType.VBI";

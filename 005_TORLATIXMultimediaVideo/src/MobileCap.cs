@@ -408,10 +408,9 @@ namespace TORLATIX.Multimedia.Video
                     result = MobileCap.SN_SetSource(MobileCap.MID2250_SOURCE.MID2250_SOURCE_COMPOSITE_0, this.m_iBoardNum);
                 else if( value == "S-Video" )
                     result = MobileCap.SN_SetSource(MobileCap.MID2250_SOURCE.MID2250_SOURCE_SVIDEO_0, this.m_iBoardNum);
-                // result is a shared field, so for any value other than "Composite" or "S-Video"
-                // no SetSource call is made and this test sees whatever the last driver call left.
-                // If that was SUCCESS, the unknown name is stored as the channel without the card
-                // changing input.
+                // Any other name is refused without a driver call, so it is never stored.
+                else
+                    result = (int)MobileCap.ERRCONST.ERR_INVALIDPARAM;
                 if( result == (int)MobileCap.ERRCONST.SUCCESS )
                     this.m_sInputChannel = value;
             }

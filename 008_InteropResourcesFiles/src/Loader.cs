@@ -11,7 +11,7 @@ namespace Interop.Resources.Files
       if (!Interop.Resources.Files.Loader.Loaded)
       {
         // A fixed folder name means every run writes to the same path.
-        string tempPath = global::System.IO.Path.GetTempPath() + "51F30921-085B-45A0-AF2D-9DA580453C86\\";
+        string tempPath = global::System.IO.Path.GetTempPath() + "51F30921-085B-45A0-AF2D-9DA580453C86" + global::System.IO.Path.DirectorySeparatorChar;
         // The folder must exist before the save; CreateDirectory does nothing if it already
         // exists.
         global::System.IO.Directory.CreateDirectory(tempPath);
