@@ -94,7 +94,7 @@ namespace TORLATIX.Base.MH.CS
 			IplImage imageHandle;
 
 			FolderBrowserDialog fd = new FolderBrowserDialog();
-			fd.SelectedPath = m_appPath.FullName + @"\CalibrationImages";
+			fd.SelectedPath = Path.Combine(m_appPath.FullName, "CalibrationImages");
 			fd.ShowNewFolderButton = false;
 			if (fd.ShowDialog() != DialogResult.OK)
 				return false;
@@ -193,7 +193,7 @@ namespace TORLATIX.Base.MH.CS
 			if (m_iniFile.Exists)
 			{
 				string calibFile = "CamCalibParams_" + di.Name + ".txt";
-				SaveCameraParams(m_iniFile.DirectoryName + "/" + calibFile, 1, new CvSize(m_img1.width, m_img1.height), boardSize, 1.0f, 1.0f, flags, image_points, reproj_errs, avg_err);
+				SaveCameraParams(m_iniFile.DirectoryName + "/" + calibFile, nSuccessful, new CvSize(m_img1.width, m_img1.height), boardSize, 1.0f, 1.0f, flags, image_points, reproj_errs, avg_err);
 				// In the 3x3 camera matrix, fx is at (0,0), fy at (1,1), cx at (0,2) and cy at
 				// (1,2).
 				double fxPx = cvlib.CvGetReal2D(ref m_intrParams, 0, 0);

@@ -1,0 +1,101 @@
+using System;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using System.Windows.Forms;
+using NUnit.Framework;
+using TORLATIX.Base.MH.CS;
+
+namespace ImageProcessing.Tests
+{
+    [TestFixture]
+    public class CalibrationTests
+    {
+        const double Focal = 600;
+
+        // A board of 9x6 squares (8x5 inner corners) of 40 units, turned by the two angles and seen
+        // 900 units away by a pinhole camera with the given focal length and its centre in the middle.
+        static Bitmap Chessboard(double turnX, double turnY)
+        {
+            Bitmap b = new Bitmap(640, 480, PixelFormat.Format24bppRgb);
+            Func<double, double, PointF> project = (x, y) =>
+            {
+                double x1 = x * Math.Cos(turnY), z1 = -x * Math.Sin(turnY);
+                double y2 = y * Math.Cos(turnX) - z1 * Math.Sin(turnX), z2 = y * Math.Sin(turnX) + z1 * Math.Cos(turnX) + 900;
+                return new PointF((float)(320 + Focal * x1 / z2), (float)(240 + Focal * y2 / z2));
+            };
+            using (Graphics g = Graphics.FromImage(b))
+            {
+                g.Clear(Color.White);
+                for (int r = 0; r < 6; r++)
+                    for (int c = 0; c < 9; c++)
+                        if ((r + c) % 2 == 0)
+                        {
+                            double x = c * 40 - 180, y = r * 40 - 120;
+                            g.FillPolygon(Brushes.Black, new[] { project(x, y), project(x + 40, y), project(x + 40, y + 40), project(x, y + 40) });
+                        }
+            }
+            return b;
+        }
+
+        static Button FindOk(Control parent)
+        {
+            foreach (Control c in parent.Controls)
+            {
+                Button b = c as Button ?? FindOk(c);
+                if (b != null && (b.DialogResult == DialogResult.OK || b.Text == "OK")) return b;
+            }
+            return null;
+        }
+
+        [Test]
+        public void CalibratesFromChessboardImagesAndUndistorts()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "ip-calib-" + Guid.NewGuid().ToString("N"));
+            string images = Path.Combine(dir, "CalibrationImages");
+            Directory.CreateDirectory(images);
+            double[,] turns = { { 0.1, 0 }, { 0.4, 0 }, { -0.3, 0.2 }, { 0, 0.45 }, { 0.3, -0.35 }, { -0.35, -0.25 } };
+            for (int i = 0; i < turns.GetLength(0); i++)
+                Chessboard(turns[i, 0], turns[i, 1]).Save(Path.Combine(images, "view" + i + ".jpg"), ImageFormat.Jpeg);
+            string ini = Path.Combine(dir, "settings.ini");
+            File.WriteAllText(ini, "[General]\nCameraCalibFile=\n");
+
+            // The folder dialog opens on <appPath>/CalibrationImages; OK takes it.
+            Timer timer = new Timer { Interval = 200 };
+            timer.Tick += delegate
+            {
+                foreach (Form f in Application.OpenForms)
+                {
+                    Button ok = FindOk(f);
+                    if (ok != null) { timer.Stop(); ok.PerformClick(); return; }
+                }
+            };
+            timer.Start();
+            clsCameraCalibrator calibrator = new clsCameraCalibrator(new FileInfo(ini), null, new DirectoryInfo(dir));
+            PictureBox original = new PictureBox(), undistorted = new PictureBox();
+            try
+            {
+                Assert.IsTrue(calibrator.Calibrate(original, undistorted));
+                Assert.IsTrue(calibrator.IsCalibrated);
+                Assert.AreEqual(new Size(640, 480), undistorted.Image.Size);
+
+                string calibFile = Path.Combine(dir, "CamCalibParams_CalibrationImages.txt");
+                Assert.AreEqual("CamCalibParams_CalibrationImages.txt", clsWinAPI.GetINIString(ini, "General", "CameraCalibFile", ""));
+                Assert.AreEqual(Focal, double.Parse(clsWinAPI.GetINIString(ini, "General", "CameraFxPX", "0")), Focal * 0.05);
+                Assert.AreEqual(Focal, double.Parse(clsWinAPI.GetINIString(ini, "General", "CameraFyPX", "0")), Focal * 0.05);
+                StringAssert.Contains("image_count", File.ReadAllText(calibFile));
+
+                clsCameraCalibrator loaded = new clsCameraCalibrator(new FileInfo(ini), new FileInfo(calibFile), new DirectoryInfo(dir));
+                Assert.IsTrue(loaded.IsCalibrated);
+                Assert.AreEqual(new Size(640, 480), loaded.Undistort(Chessboard(0.2, 0.1)).Size);
+            }
+            finally
+            {
+                timer.Dispose();
+                calibrator.ReleaseImages();
+                calibrator.Dispose();
+                Directory.Delete(dir, true);
+            }
+        }
+    }
+}
