@@ -67,6 +67,10 @@ namespace Capture.Tests
             Assert.That(box.PreviewGraphCreate(panel.Handle), Is.True);
             Control video = panel.Controls.Cast<Control>().Single();
             Assert.That(video.Visible && video.Bounds == new Rectangle(0, 0, 400, 300), "video window fills the host");
+            panel.Size = new Size(320, 240);
+            Application.DoEvents();
+            box.PreviewGraphSetWindow();
+            Assert.That(video.Bounds, Is.EqualTo(new Rectangle(0, 0, 320, 240)), "and follows its size");
             box.PreviewGraphRun();
             Assert.That(box.PreviewGraphGetState(), Is.EqualTo(MB.eIBGraphStatus.Running));
             string bmp = Path.Combine(dir, "frame.bmp");
