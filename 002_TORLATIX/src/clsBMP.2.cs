@@ -35,8 +35,8 @@ public partial class clsBMP : IDisposable
 
             BitmapData Datap = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
 
-            // Starts one pixel in from the locked corner so every neighbour offset in arr stays
-            // inside the locked buffer.
+            // Starts one pixel in from the region's corner so every neighbour offset in arr stays
+            // inside the region.
             int offset = startX * m_stride + startY * m_bytePerPixel;
             byte* ptr = (byte*)Datap.Scan0.ToPointer() + region.Y * m_stride + region.X * m_bytePerPixel;
 

@@ -1199,7 +1199,7 @@ public partial class clsBMP : IDisposable
 
                                     sPos = 0;
 
-                                    // Buffer row absy holds the window row yBufferPos rows above it.
+                                    // Buffer row absy holds window row absy - yBufferPos (the row ring's rotation).
                                     for (absy = 0; absy < filterMask; absy++)
                                     {
                                         nOffset = filterOffset + cache[xPos, (absy - yBufferPos + filterMask) % filterMask];
@@ -1246,8 +1246,8 @@ public partial class clsBMP : IDisposable
                             // window.
                             if (y < regionHeight - 1)
                             {
-                                // Buffer column absx holds the window column that is the column
-                                // ring's turn (xBufferPos, one more while moving left) to its left.
+                                // Buffer column absx holds window column absx minus the column
+                                // ring's rotation (xBufferPos, or xBufferPos + 1 while moving left).
                                 nY = yBufferPos * filterMask;
 
                                 for (absx = 0; absx < filterMask; absx++)

@@ -353,7 +353,7 @@ namespace TORLATIX.Base.MH.CS
         // Slightly modified version of an AForge.Net funtion.
         public unsafe Rectangle FCorrelateFast(clsBMP template, Rectangle searcharea, ref float probability, int xMedianpos)
         {
-            // The search area is clipped to the image before it is used as the lock rectangle.
+            // The search area is clipped to the image before its corner becomes the origin of ptr.
             CheckRegion(ref searcharea, m_width, m_height);
 
             int width = template.width;
@@ -554,7 +554,7 @@ namespace TORLATIX.Base.MH.CS
                 }
             }
 
-            // The matching was done in coordinates relative to the locked search area. Adding its
+            // The matching was done in coordinates relative to the search area. Adding its
             // origin converts the result back into image coordinates.
             validMatch.X += searcharea.X;
             validMatch.Y += searcharea.Y;

@@ -152,7 +152,7 @@ namespace TORLATIX.Base.MH.CS
                 if (curoffset >= divoffset)
                   curoffset = 0;
 
-                // Ring row slot rows holds the window row that is curpointer rows above it.
+                // Ring row slot rows holds window row rows - curpointer (the row ring's rotation).
                 for (int rows = 0; rows < divoffset; rows++)
                 {
                   int index2 = cursor + basecord[edgecol, (rows - curpointer + divoffset) % divoffset];
@@ -194,8 +194,8 @@ namespace TORLATIX.Base.MH.CS
             // entering bottom row. curpointer then advances and wraps within 0..diameter.
             if (y < (sy - 1))
             {
-              // Ring column slot cols holds the window column that is the column ring's turn
-              // (curoffset, one more while moving left) to its left.
+              // Ring column slot cols holds window column cols minus the column ring's rotation
+              // (curoffset, or curoffset + 1 while moving left).
               newoffset = curpointer * divoffset;
               for (int cols = 0; cols < divoffset; cols++)
               {
