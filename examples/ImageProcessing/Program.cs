@@ -2,6 +2,7 @@
 // operation and saves the result (JPG, BMP or PNG by the output's extension).
 //   ImageProcessing.exe <operation> <input> <output> [managed]
 //   ImageProcessing.exe calibrate <ini file> <output>      (asks for the folder of chessboard *.jpg)
+//   ImageProcessing.exe translate <folder of .lng files> <language>
 //   ImageProcessing.exe cpu
 using System;
 using System.Collections;
@@ -19,6 +20,7 @@ static class Program
         clsBMP.Init();
         if (args[0] == "cpu") { Console.WriteLine(clsBMP.GetCPUtype()); return; }
         if (args[0] == "calibrate") { Calibrate(args[1], args[2]); return; }
+        if (args[0] == "translate") { Translate(args[1], args[2]); return; }
         clsBMP.USEIPP = args.Length < 4 || args[3] != "managed";
         clsBMP img = new clsBMP(args[1]);
         if (img.bitmap == null) return;
@@ -98,6 +100,21 @@ static class Program
                 new clsBMP((Bitmap)undistorted.Image).SavePNG(output);
             Console.WriteLine("calibrated: " + calibrator.IsCalibrated);
         };
+        Application.Run(form);
+    }
+
+    // Translates a small form (frmMain, panel1.btnOk) with the .lng files of a folder and shows it.
+    static void Translate(string folder, string language)
+    {
+        Form form = new Form { Name = "frmMain", Text = "frmMain", Width = 300, Height = 120 };
+        Panel panel = new Panel { Name = "panel1", Dock = DockStyle.Fill };
+        Button ok = new Button { Name = "btnOk", Text = "btnOk", Left = 100, Top = 20 };
+        panel.Controls.Add(ok);
+        form.Controls.Add(panel);
+        clsTranslator translator = new clsTranslator(new DirectoryInfo(folder));
+        Console.WriteLine("languages: " + string.Join(", ", translator.GetValvaRiaLanguages()));
+        translator.Translate(form, language, false);
+        Console.WriteLine("{0} / {1}", form.Text, ok.Text);
         Application.Run(form);
     }
 }
