@@ -88,8 +88,10 @@ namespace ImageProcessing.Tests
             Color o = src.GetPixel(1, 0), r = img.bitmap.GetPixel(2, 1);
             Assert.AreEqual(Color.FromArgb(255 - o.R, 255 - o.G, 255 - o.B), r);
 
+            // A resized image has been drawn on by a Graphics, and turns as well.
             img.Resize(6, 10, InterpolationMode.NearestNeighbor);
-            Assert.AreEqual(new Size(6, 10), img.bitmap.Size);
+            img.RotateFlip(RotateFlipType.Rotate270FlipNone);
+            Assert.AreEqual(new Size(10, 6), img.bitmap.Size);
         }
 
         [Test]

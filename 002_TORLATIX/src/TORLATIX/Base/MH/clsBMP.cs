@@ -705,6 +705,9 @@ namespace TORLATIX.Base.MH.CS
         // Rotate the image
         public void RotateFlip(RotateFlipType type)
         {
+            // Mono's libgdiplus crashes turning a 24-bit bitmap that a Graphics has drawn on (as
+            // Resize does); it turns a copy of it.
+            m_bitmap = m_bitmap.Clone(new Rectangle(0, 0, m_width, m_height), m_bitmap.PixelFormat);
             m_bitmap.RotateFlip(type);
             // A 90 or 270 degree rotation swaps the width and height, so both are re-read from the
             // bitmap, and the stride with them.
