@@ -264,11 +264,10 @@ Public Class UsrMediaPlayerDirectShow
     End Property
 
     ''' <summary>
-    ''' The step is always +1 whatever dValue is. The new rate is sent to the player only if it
-    ''' stays at or below m_SpeedMax, and Speed is updated only when the player accepts it.
+    ''' The step is always +1 whatever dValue is. The new speed is kept only if it stays at or
+    ''' below m_SpeedMax; Timer_Tick plays it by position jumps while the player's rate stays 1.
     ''' </summary>
     Public Overrides Function SpeedIncrease(Optional ByVal dValue As Double = 1) As Boolean
-        Dim bRet As Boolean
         Dim newSpeed As Double = Speed
         newSpeed += 1
         If newSpeed = 0 Then
@@ -277,32 +276,26 @@ Public Class UsrMediaPlayerDirectShow
         If newSpeed > m_SpeedMax Then
             Exit Function
         End If
-        bRet = (m_objVideoPlayer.PlaybackRate(newSpeed))
-        If bRet Then
-            Speed = newSpeed
-            lbSpeed.Text = Speed
-        End If
+        Speed = newSpeed
+        lbSpeed.Text = Speed
+        Return True
     End Function
 
     ''' <summary>
-    ''' The new speed is Speed + dValue, -1 by default. It is rejected below m_SpeedMin, and
-    ''' Speed changes only if the player accepts the rate.
+    ''' The new speed is Speed + dValue, -1 by default. It is rejected below m_SpeedMin.
     ''' </summary>
     Public Overrides Function SpeedDecrease(Optional ByVal dValue As Double = -1) As Boolean
-        Dim bRet As Boolean
         Dim newSpeed As Double = Speed + dValue
         If newSpeed = 0 Then
-            Speed = Speed - 0.5
+            newSpeed = Speed - 0.5
         End If
         If m_SpeedMin > newSpeed Then
             Exit Function
 
         End If
-        bRet = (m_objVideoPlayer.PlaybackRate(newSpeed))
-        If bRet Then
-            Speed = newSpeed
-            lbSpeed.Text = Speed
-        End If
+        Speed = newSpeed
+        lbSpeed.Text = Speed
+        Return True
 
     End Function
 
@@ -355,10 +348,10 @@ Public Class UsrMediaPlayerDirectShow
             'play the graph
             If m_objVideoPlayer.PlaybackGetState <> clsVideoPlayer.MediaPlayerState.Playing Then
                 m_objVideoPlayer.PlaybackGetState = clsVideoPlayer.MediaPlayerState.Playing
-                ' Every start from a non-playing state reloads the file, including a resume
-                ' from Paused. The owner window here is m_oHWndOwner, which stays IntPtr.Zero
-                ' until Init is called.
-                m_objVideoPlayer.Load(m_strVideoURL, m_oHWndOwner, Me.Handle, Me.PicBackgroungVideoArea)
+                ' A start from stopped or finished reloads the file; a paused graph resumes where
+                ' it is. The owner window here is m_oHWndOwner, which stays IntPtr.Zero until Init
+                ' is called.
+                If m_objVideoPlayer.PlaybackGetState <> clsVideoPlayer.MediaPlayerState.Paused Then m_objVideoPlayer.Load(m_strVideoURL, m_oHWndOwner, Me.Handle, Me.PicBackgroungVideoArea)
                 lbDurationTime.Text = m_objVideoPlayer.DurationToString()
                 Timer.Start()
                 m_objVideoPlayer.PlaybackStart()

@@ -322,6 +322,7 @@ Public Class UsrMediaPlayerGarleza
             Speed = dNuevaVelocidad
             Me.dlgVideoPlayBackProperties.SetVideoPlayBackRate(Speed)
             Me.UpadteLabelSpeedValue()
+            Return True
         End If
     End Function
 
@@ -338,6 +339,7 @@ Public Class UsrMediaPlayerGarleza
             Speed = dNuevaVelocidad
             Me.dlgVideoPlayBackProperties.SetVideoPlayBackRate(Speed)
             Me.UpadteLabelSpeedValue()
+            Return True
         End If
     End Function
 
@@ -402,6 +404,7 @@ Public Class UsrMediaPlayerGarleza
             btnPlayPause.Image = ImageList1.Images(0)
             statusBar.Text = " Paused"
             Timer.Stop()
+            OnPaused(Me, New EventArgs)
 
         Else
             btnPlayPause.Image = ImagePlay
@@ -411,6 +414,7 @@ Public Class UsrMediaPlayerGarleza
             oGarlezaComponent.ExecuteFunction(clsVideoPlayback.enmVPFuncID.vpfidPlay)
             ' The rate is kept in this control and applied again after every Play.
             oGarlezaComponent.SetValue(clsVideoPlayback.enmVPFuncID.vpfidSetPlaybackRate, Speed)
+            OnRun(Me, New EventArgs)
         End If
 
     End Sub
@@ -476,7 +480,9 @@ Public Class UsrMediaPlayerGarleza
         '-----------------------------------------------------------
         If oGarlezaComponent.GetValue(clsVideoPlayback.enmVPFuncID.vpfidGetVolume) <> -10000 Then
             ' do audio off
+            oGarlezaComponent.ExecuteFunction(clsVideoPlayback.enmVPFuncID.vpfidSetVolume, -10000)
             bntSpeaker.BackColor = Color.Red
+            Return False
         Else
             'if the audio is off then the value=0
 
@@ -484,6 +490,7 @@ Public Class UsrMediaPlayerGarleza
             '--------------------
             oGarlezaComponent.ExecuteFunction(clsVideoPlayback.enmVPFuncID.vpfidSetVolume, 0)
             bntSpeaker.BackColor = Color.Green
+            Return True
         End If
 
     End Function
@@ -519,10 +526,12 @@ Public Class UsrMediaPlayerGarleza
     End Sub
 
     Private Sub btnSpeedDecrease_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnSpeedDecrease.Click
+        OnbtnDecSpeedClick(sender, e)
         SpeedDecrease()
     End Sub
 
     Private Sub btnSpeedIncrease_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnSpeedIncrease.Click
+        OnIncSpeedClick(sender, e)
         SpeedIncrease()
     End Sub
 
@@ -539,15 +548,7 @@ Public Class UsrMediaPlayerGarleza
 #Region "Asincronus Timers"
     Private Sub Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Timer.Tick
         If IsPlaying() Then 'If is playing
-
-            'Vized Correct  Timer.interval correc . whe the  timer change don't forget to put here the correct value
-            Dim dSecondsSincelastTick As Double = Timer.Interval * (Speed - 1) / 1000
-
-
-            If Speed <> 1 Then
-                CurrentPosition = CurrentPosition + dSecondsSincelastTick
-
-            End If
+            ' The speed is the engine's playback rate, set with it; no position jumps here.
 
         ElseIf IsPaused() Then
 
@@ -571,7 +572,7 @@ Public Class UsrMediaPlayerGarleza
             Speed = 1
             UpadteLabelSpeedValue()
             Timer.Enabled = False
-            btnPlayPause.Image = ImagePlay
+            btnPlayPause.Image = ImageList1.Images(0)
             lbCurrentTime.Text = CurrentPositionFormated
             statusBar.Text = " Media Finished"
 

@@ -19,7 +19,7 @@ Partial Friend Class clsVideoPlayer
     Private m_sCurrentVideoFile As String
     Private m_bkColorVideo As Color = Color.Black
 
-    Private m_EMediaState As MediaPlayerState
+    Private m_EMediaState As MediaPlayerState = MediaPlayerState.MediaFinished
     Private m_ClipRatio As Single
     Private m_PicRatio As Single
 
@@ -175,8 +175,8 @@ Partial Friend Class clsVideoPlayer
     Friend Property PlaybackGetState() As MediaPlayerState
         Get
             Dim CurrState As Integer
-            ' No graph loaded reports MediaFinished.
-            If m_oMediaControl Is Nothing Then Return MediaPlayerState.MediaFinished
+            ' With no graph loaded the state last set is reported, MediaFinished at first.
+            If m_oMediaControl Is Nothing Then Return m_EMediaState
             ' Waits up to 1000 ms for a pending state change; the enum values 0, 1 and 2 match
             ' the DirectShow stopped, paused and running codes.
             m_oMediaControl.GetState(1000, CurrState)
@@ -220,12 +220,11 @@ Partial Friend Class clsVideoPlayer
                 ' get a bitmap from basicVideo2
                 m_oBasicVideo.GetCurrentImage(buf_sz, Buffer(0))
 
-                Buffer(21) = &H0
-                Buffer(22) = &H0
-                Buffer(24) = &H12
-                Buffer(25) = &HB
-                Buffer(28) = &H12
-                Buffer(29) = &HB
+                ' Header bytes 21-22 (image size) to 0, bytes 24-25 and 28-29 (pixels per meter)
+                ' to &HB12; the header's bytes 20-31 are the Integers 5 to 7.
+                Buffer(5) = Buffer(5) And &HFF0000FF
+                Buffer(6) = (Buffer(6) And &HFFFF0000) Or &HB12
+                Buffer(7) = (Buffer(7) And &HFFFF0000) Or &HB12
 
                 ' turn the returned Buffer into a bitmap file by adding a BitmapFileHeader
                 BufferHeader(0) = &H42
@@ -393,8 +392,8 @@ Partial Friend Class clsVideoPlayer
         Finally
             ' Frees the COM collection references at once instead of waiting for finalization;
             ' exceptions still propagate after this.
-            If oFilters IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(oFilters)
-            If oPins IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(oPins)
+            If oFilters IsNot Nothing AndAlso Marshal.IsComObject(oFilters) Then Runtime.InteropServices.Marshal.ReleaseComObject(oFilters)
+            If oPins IsNot Nothing AndAlso Marshal.IsComObject(oPins) Then Runtime.InteropServices.Marshal.ReleaseComObject(oPins)
         End Try
         Return sAux
     End Function
