@@ -36,14 +36,14 @@ Public Class clsInterFace
 
     Dim frmMain As Windows.frmMain
     Dim objPathFinder As clsPathFinder
-    ' Reads the language files (<CODE>_ValvaRiaViewer.lng) once per process, from a folder beside the program.
+    ' Reads the language files (<CODE>_ValvaRiaViewer.lng) once per process, from a folder beside this program.
     Private Shared objLanguageReader As clsLanguageReader
 
     Public Sub New()
         'Cree l'objet
         Try
             objPathFinder = New clsPathFinder
-            If objLanguageReader Is Nothing Then objLanguageReader = New clsLanguageReader(System.IO.Path.Combine(Application.StartupPath, "PelreLorLng"))
+            If objLanguageReader Is Nothing Then objLanguageReader = New clsLanguageReader(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(GetType(clsInterFace).Assembly.Location), "PelreLorLng"))
         Catch ex As Exception
             Throw ex
         End Try
