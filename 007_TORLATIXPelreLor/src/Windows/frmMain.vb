@@ -143,8 +143,7 @@ Namespace Windows
 
         Private Sub setPhoto(ByVal sPath As String)
             If System.IO.File.Exists(sPath) Then
-                ' Image.FromFile keeps the file locked until the image is disposed, so the old
-                ' photo is released before the next one is loaded.
+                ' The old photo is released before the next one is loaded.
                 If Not ptrBoxJointPhotos.Image Is Nothing Then
                     ptrBoxJointPhotos.Image.Dispose()
 
