@@ -121,6 +121,9 @@ Public Class TemplateParser
             Dim fieldMatch As System.Text.RegularExpressions.Match = regFields.Matches(content).Item(index)
             If Not fieldMatch Is Nothing Then
                 field = New TemplateStaticField(fieldMatch, content)
+                ' The field's StateBits line is read as the whole parse reads it.
+                Dim stateBitsMatch As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(field.ToString, "StateBits=(\d*)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                If stateBitsMatch.Success Then ReadStateBits(field, stateBitsMatch.Groups(1).Value)
                 If Not ModCustomMethods.CollectionContains(m_colFields, field.FieldName) Then
                     m_colFields.Add(field, field.FieldName.ToLower)
                 End If

@@ -113,6 +113,8 @@ Public Class TemplateParserTests
         ' the last field
         Assert.AreEqual("Length in m", oEditor.GetField("s_length").ToolTip)
         StringAssert.EndsWith("StateBits=66", oEditor.GetField("s_length").ToString)
+        Assert.AreEqual(TemplateStaticField.g_Alignment.PosRight, oEditor.GetField("s_length").Alignment)
+        Assert.AreEqual(TemplateStaticField.g_DataType.NumericDecimal, oEditor.GetField("s_length").DataType)
     End Sub
 
     <Test>
