@@ -103,6 +103,8 @@ Public Class clsInterFace
     Public Shared Sub Main()
         ' The full command line, including the executable path, is scanned for tokens.
         Dim sCmd As String = Environment.CommandLine
+        ' Without a command line of its own (Unix), the runtime rebuilds it and quotes a token that holds a blank; the arguments are intact.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then sCmd = String.Join(" ", Environment.GetCommandLineArgs())
         Dim a As New clsInterFace()
         a.ExecuteCommandLine(sCmd)
     End Sub

@@ -20,10 +20,10 @@ Public Class Desk
     Public Sub Prepare()
         Root = Path.Combine(Path.GetTempPath(), "pdfviewer-tests-" & Guid.NewGuid().ToString("N"))
         Folder = Path.Combine(Root, "project")
-        Directory.CreateDirectory(Path.Combine(Folder, "sub", "deep"))
+        Directory.CreateDirectory(Path.Combine(Folder, "sub", "deep dir"))
         File.WriteAllText(Path.Combine(Folder, "a.pdf"), New String("a"c, 3000))
         File.WriteAllText(Path.Combine(Folder, "sub", "B.PDF"), New String("b"c, 900))
-        File.WriteAllText(Path.Combine(Folder, "sub", "deep", "c.pdf"), New String("c"c, 1000))
+        File.WriteAllText(Path.Combine(Folder, "sub", "deep dir", "c.pdf"), New String("c"c, 1000))
         File.WriteAllText(Path.Combine(Folder, "notes.txt"), "not a pdf")
 
         Dim bin As String = Path.Combine(Root, "bin")

@@ -90,14 +90,14 @@ Public Class JobTests
     End Sub
 
     <Test>
-    Public Sub ZaltaVikStartsTheViewerWithItsCommandLine()
+    Public Sub ZaltaVikStartsTheViewerWithItsCommandLineForAPathWithABlank()
         ' The viewer is installed as ZaltaVik/ZaltaVik.exe below the caller's folder, with its language files.
         Dim zaltaVik As String = Path.Combine(Application.StartupPath, "ZaltaVik")
         Directory.CreateDirectory(Path.Combine(zaltaVik, "ValvaRiaPDFViewerLng"))
         Try
             File.Copy(GetType(clsInterFace).Assembly.Location, Path.Combine(zaltaVik, "ZaltaVik.exe"), True)
             File.Copy(Path.Combine(TestContext.CurrentContext.TestDirectory, "ValvaRiaPDFViewerLng", "UK_ValvaRiaPDFViewer.lng"), Path.Combine(zaltaVik, "ValvaRiaPDFViewerLng", "UK_ValvaRiaPDFViewer.lng"), True)
-            Dim pdf As String = Path.Combine(Desk.Folder, "sub", "deep", "c.pdf")
+            Dim pdf As String = Path.Combine(Desk.Folder, "sub", "deep dir", "c.pdf")
             Call New ClsZaltaVik().ShowPDFVIEWER("UK", pdf)
             Assert.That(Desk.OpenedFiles(), [Is].EqualTo({pdf}))
         Finally
