@@ -73,8 +73,7 @@ Public Class clsInterFace
                     objPathFinder.InspectionFolder = params(2)
                     objPathFinder.ObservationFolder = params(3)
                     objPathFinder.ObservationNumber = params(4)
-                    ' Only LOAD probes folders; MOVE keeps the project folder from the last
-                    ' LOAD.
+                    ' MOVE keeps the project folder from the last LOAD.
                     objPathFinder.ProbeFolders()
 
                     objPathFinder.MoveOn()
@@ -84,6 +83,8 @@ Public Class clsInterFace
                     objPathFinder.InspectionFolder = params(1)
                     objPathFinder.ObservationFolder = params(2)
                     objPathFinder.ObservationNumber = params(3)
+                    ' Lists the observations of the inspection moved to, which may be another one.
+                    objPathFinder.ProbeFolders()
                     objPathFinder.MoveOn()
                     ShowWindow()
                 Case "HIDE"
@@ -158,12 +159,14 @@ Public Class clsInterFace
             ' show. The window object is created even when they are not.
             error1 = objPathFinder.IsValidFolder
             If error1.Equals("") Then
-                frmMain.SetPaths(objPathFinder, Me)
                 ' Toggling TopMost brings the window in front of the host once without pinning
                 ' it above other windows.
                 frmMain.TopMost = True
                 frmMain.Show()
                 frmMain.TopMost = False
+                ' Set after the show: the form's first show scales all its controls by its
+                ' AutoScaleBaseSize against the font's, the photo box too.
+                frmMain.SetPaths(objPathFinder, Me)
             Else
                 MessageBox.Show(error1 + " Therefore no data will be displayed. ", "PelreLor", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 Return

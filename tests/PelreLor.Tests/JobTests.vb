@@ -52,6 +52,26 @@ Public Class JobTests
     End Sub
 
     <Test>
+    Public Sub Move_ToAnotherSectionAndInspection_ShowsIt_AndTheToolbarStepsThere()
+        ' JointExplorer\3\2\{40,100}: copies of observations 4 and 10.
+        For Each n As String In {"4", "10"}
+            Dim obs As String = Path.Combine(Tree.Project, "JointExplorer", "3", "2", n & "0")
+            Directory.CreateDirectory(obs)
+            For Each f As String In Directory.GetFiles(Path.Combine(Tree.Inspection, n))
+                File.Copy(f, Path.Combine(obs, Path.GetFileName(f)), True)
+            Next
+        Next
+        host.Load("3", "1")
+        Assert.That(Tree.NextMessage(Sub() host.Send("MOVE", "3|2|40|7")), [Is].Null)
+        Dim w As frmMain = host.Window
+        Assert.That(w.ptrBoxJointPhotos.Image.Size, [Is].EqualTo(New Size(40, 240)))
+        Assert.That(Enabled(w), [Is].EqualTo("False,False,True,True"))
+        Press(w, "Next")
+        Assert.That(w.txtGaps.Text, [Is].EqualTo("10"))
+        Assert.That(host.Received, [Is].EqualTo({"MOVEON 3|2|100"}))
+    End Sub
+
+    <Test>
     Public Sub Toolbar_StepsThroughTheObservations_AndTellsTheHost()
         host.Load("3", "1")
         Dim w As frmMain = host.Window
@@ -67,6 +87,12 @@ Public Class JobTests
         Assert.That(w.txtGaps.Text, [Is].EqualTo("3"))
         Press(w, "Last")
         Assert.That(host.Received, [Is].EqualTo({"MOVEON 1|1|4", "MOVEON 1|1|10", "MOVEON 1|1|4", "MOVEON 1|1|3", "MOVEON 1|1|10"}))
+    End Sub
+
+    <Test>
+    Public Sub Load_ShowsTheFirstPhotoAtItsSize()
+        host.Load("4", "1")
+        Assert.That(host.Window.ptrBoxJointPhotos.Size, [Is].EqualTo(New Size(40, 240)))
     End Sub
 
     <Test>
