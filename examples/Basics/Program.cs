@@ -88,7 +88,7 @@ static class Program {
     Console.WriteLine("COM test object: {0}.{1}.{2} {3}", iMajor, iMinor, iRev, com.GetAppPathAndName());
     Console.WriteLine("Screen: {0} x {1}", Win32.GetSystemMetricsX(), Win32.GetSystemMetricsY());
     Win32.ProcessInfo pi = new Win32.ProcessInfo();
-    Console.WriteLine("CreateProc touch: {0}, process {1}", Win32.CreateProc("touch", Path.Combine(sDir, "created.txt"), pi), pi.ProcessId);
+    Console.WriteLine("CreateProc touch: {0}, process {1}", Win32.CreateProc("touch", "\"" + Path.Combine(sDir, "created.txt") + "\"", pi), pi.ProcessId);
 
     if (args.Length > 1) {
       // shows the translated form; half way the helpers read its title and, with "full", fill the screen

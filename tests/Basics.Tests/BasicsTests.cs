@@ -83,6 +83,16 @@ namespace Basics.Tests {
     }
 
     [Test]
+    public void NonAsciiTextIsReadBackAsWritten() {
+      TORLATIXSettings set = new TORLATIXSettings(Setup.Dir, "", "Umlaut");
+      set.WriteSetting("Ort", "Stadt", "Köln-Süd");
+      Assert.That(set.GetSettingString("Ort", "Stadt", ""), Is.EqualTo("Köln-Süd"));
+      Assert.That(set.GetSetting("Ort", "Stadt", ""), Is.EqualTo("Köln-Süd"));
+      File.WriteAllText(Path.Combine(Setup.Dir, "Hand.ini"), "[Ort]\r\nStadt=Hauptstraße 5\r\n");
+      Assert.That(new TORLATIXSettings(Setup.Dir, "", "Hand").GetSettingString("Ort", "Stadt", ""), Is.EqualTo("Hauptstraße 5"));
+    }
+
+    [Test]
     public void WithoutDocumentReadsGiveDefaultsAndWritesAreIgnored() {
       TORLATIXSettings none = new TORLATIXSettings();
       none.WriteSetting("A", "B", 1);
@@ -194,6 +204,20 @@ namespace Basics.Tests {
       Assert.That(file.Text, Is.EqualTo("File"));
       Assert.That(open.Text, Is.EqualTo("Open"));
     }
+    [Test]
+    public void AnAnsiFileWithoutByteOrderMarkIsReadInTheAnsiCodePage() {
+      string dir = Setup.NewDir("ansi");
+      File.WriteAllText(Path.Combine(dir, "GERMANY_App.lng"), "[frmTest]\r\nfrmTest=Größe\r\nbtnOk=Übernehmen\r\n",
+                        System.Text.Encoding.GetEncoding(1252));
+      TORLATIXLanguage lang = new TORLATIXLanguage(dir, "App");
+      Assert.That(lang.SetNewLanguage(TORLATIXLanguage.eLanguages.lngGERMANY), Is.True);
+      Form frm = new Form { Name = "frmTest" };
+      Button ok = new Button { Name = "btnOk" };
+      frm.Controls.Add(ok);
+      lang.TranslateForm(frm);
+      Assert.That(frm.Text, Is.EqualTo("Größe"));
+      Assert.That(ok.Text, Is.EqualTo("Übernehmen"));
+    }
   }
 
   [TestFixture]
@@ -280,6 +304,29 @@ namespace Basics.Tests {
         // Mono counts a frame around the window that fills the screen
         Assert.That(frm.Width, Is.GreaterThanOrEqualTo(Win32.GetSystemMetricsX()));
         Assert.That(frm.Height, Is.GreaterThanOrEqualTo(Win32.GetSystemMetricsY()));
+      }
+    }
+
+    [Test]
+    public void FormsFindEachOtherByTitleUnderAWindowManager() {
+      System.Diagnostics.Process wm = System.Diagnostics.Process.Start("openbox");
+      try {
+        System.Threading.Thread.Sleep(1000);
+        using (Form a = new Form { Text = "Alpha Inspektion 4711" })
+        using (Form b = new Form { Text = "Beta Prüfung 0815" }) {
+          a.Show();
+          b.Show();
+          for (int i = 0; i < 40 && Win32.FindWindowWithTitle(a.Handle, b.Text) != b.Handle; i++) {
+            Application.DoEvents();
+            System.Threading.Thread.Sleep(50);
+          }
+          Assert.That(Win32.FindWindowWithTitle(a.Handle, "Beta Prüfung 0815"), Is.EqualTo(b.Handle));
+          Assert.That(Win32.FindWindowWithTitle(b.Handle, "Alpha Inspektion 4711"), Is.EqualTo(a.Handle));
+          Assert.That(Win32.FindWindowWithTitle(a.Handle, "Gamma " + Guid.NewGuid()), Is.EqualTo(IntPtr.Zero));
+        }
+      } finally {
+        wm.Kill();
+        wm.WaitForExit();
       }
     }
 

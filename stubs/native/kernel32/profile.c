@@ -2,8 +2,10 @@
  * Reads and writes real INI files line by line as Windows does: sections and keys without regard to
  * case, values trimmed and stripped of one pair of surrounding quotes, defaults, NUL-separated lists
  * ended by a double NUL, Windows' return values and truncation. Comment and other lines are kept on
- * write. A strings are UTF-8 (Mono's marshalling), W strings UTF-16; files are read as UTF-8, or as
- * UTF-16LE when they start with its BOM (and then written back so). The file name is used as given. */
+ * write. A strings are UTF-8 (Mono's marshalling), their counts in characters as the caller's string holds
+ * them; W strings UTF-16. A file's text is UTF-16LE when it starts with its BOM, else UTF-8 when it is valid
+ * UTF-8, else Windows-1252 (the ANSI code page Windows reads such a file in); a file is written back in the
+ * encoding it was read in. The file name is used as given. */
 #include <stdio.h>
 #include <stdlib.h>
 #include <string.h>
@@ -51,15 +53,57 @@ static size_t u2w(const char *s, size_t n, WCHAR *w)
     return o;
 }
 
+/* Windows-1252's characters 0x80-0x9F (the five it lacks stay as they are, as Windows reads them) */
+static const WCHAR cp1252[32] = { 0x20AC, 0x81, 0x201A, 0x192, 0x201E, 0x2026, 0x2020, 0x2021, 0x2C6, 0x2030, 0x160,
+    0x2039, 0x152, 0x8D, 0x17D, 0x8F, 0x90, 0x2018, 0x2019, 0x201C, 0x201D, 0x2022, 0x2013, 0x2014, 0x2DC, 0x2122,
+    0x161, 0x203A, 0x153, 0x9D, 0x17E, 0x178 };
+
+static int is_utf8(const unsigned char *s)
+{
+    int k;
+    while (*s) {
+        k = *s < 0x80 ? 0 : *s >= 0xC2 && *s < 0xE0 ? 1 : *s >= 0xE0 && *s < 0xF0 ? 2 : *s >= 0xF0 && *s < 0xF5 ? 3 : -1;
+        if (k < 0) return 0;
+        for (s++; k > 0; k--, s++) if ((*s & 0xC0) != 0x80) return 0;
+    }
+    return 1;
+}
+
+/* a UTF-8 line in Windows-1252, '?' for what it lacks */
+static char *u2a(const char *s)
+{
+    size_t n = strlen(s), i, k;
+    WCHAR *w = malloc((n + 1) * sizeof(WCHAR));
+    char *a;
+    n = u2w(s, n, w);
+    a = malloc(n + 1);
+    for (i = 0; i < n; i++) {
+        for (k = 0; k < 32 && cp1252[k] != w[i]; k++) ;
+        a[i] = w[i] < 0x80 || (w[i] >= 0xA0 && w[i] < 0x100) ? w[i] : k < 32 ? 0x80 + k : '?';
+    }
+    a[n] = 0;
+    free(w);
+    return a;
+}
+
+/* UTF-16 units of n bytes of UTF-8 */
+static size_t units(const char *s, size_t n)
+{
+    size_t i, u = 0;
+    for (i = 0; i < n; i++)
+        if (((unsigned char)s[i] & 0xC0) != 0x80) u += (unsigned char)s[i] >= 0xF0 ? 2 : 1;
+    return u;
+}
+
 /* ---- the file as lines ---- */
-typedef struct { char **l; int n; int utf16; const char *eol; } ini_t;
+typedef struct { char **l; int n; int utf16, ansi; const char *eol; } ini_t;
 
 static void ini_load(ini_t *f, const char *path)
 {
     FILE *fp = fopen(path, "rb");
     char *buf = NULL, *p;
     long len = 0;
-    f->l = NULL; f->n = 0; f->utf16 = 0; f->eol = "\r\n";
+    f->l = NULL; f->n = 0; f->utf16 = f->ansi = 0; f->eol = "\r\n";
     if (!fp) return;
     fseek(fp, 0, SEEK_END); len = ftell(fp); fseek(fp, 0, SEEK_SET);
     buf = malloc(len + 2);
@@ -75,6 +119,15 @@ static void ini_load(ini_t *f, const char *path)
         free(w);
         f->utf16 = 1;
     } else if (len >= 3 && !memcmp(buf, "\xEF\xBB\xBF", 3)) p += 3;
+    else if (!is_utf8((unsigned char *)buf)) {
+        WCHAR *w = calloc(len + 1, sizeof(WCHAR));
+        long i;
+        for (i = 0; i < len; i++) w[i] = (unsigned char)buf[i] >= 0x80 && (unsigned char)buf[i] < 0xA0 ? cp1252[buf[i] & 31] : (unsigned char)buf[i];
+        free(buf);
+        p = buf = w2u(w);
+        free(w);
+        f->ansi = 1;
+    }
     if (len > 0 && !strstr(p, "\r\n") && strchr(p, '\n')) f->eol = "\n";
     while (*p) {
         size_t k = strcspn(p, "\r\n");
@@ -103,7 +156,11 @@ static int ini_save(ini_t *f, const char *path)
             free(w);
         }
     } else
-        for (i = 0; i < f->n; i++) fprintf(fp, "%s%s", f->l[i], f->eol);
+        for (i = 0; i < f->n; i++) {
+            char *a = f->ansi ? u2a(f->l[i]) : strdup(f->l[i]);
+            fprintf(fp, "%s%s", a, f->eol);
+            free(a);
+        }
     return fclose(fp) == 0;
 }
 
@@ -238,7 +295,8 @@ static void get_section(const char *sec, const char *file, out_t *o)
     ini_free(&f);
 }
 
-/* copies a result into the caller's buffer (size units of 1 byte or 2) as Windows does */
+/* copies a result into the caller's buffer (size units of 1 byte or 2) as Windows does; an A result is cut
+ * between characters and its count is in characters */
 static unsigned copy_out(out_t *o, int list, void *buf, unsigned size, int wide)
 {
     size_t n = o->n;
@@ -251,15 +309,17 @@ static unsigned copy_out(out_t *o, int list, void *buf, unsigned size, int wide)
     if (list) {
         if (n + 1 <= size) ret = n;
         else ret = size >= 2 ? size - 2 : 0;
+        if (!wide) while (ret && ret < n && (o->b[ret] & 0xC0) == 0x80) ret--;
         if (wide) { memcpy(buf, src, ret * 2); ((WCHAR *)buf)[ret] = 0; if (ret + 1 < size) ((WCHAR *)buf)[ret + 1] = 0; }
         else { memcpy(buf, src, ret); ((char *)buf)[ret] = 0; if (ret + 1 < size) ((char *)buf)[ret + 1] = 0; }
     } else {
         ret = n - 1 < size ? n - 1 : size - 1;
+        if (!wide) while (ret && (o->b[ret] & 0xC0) == 0x80) ret--;
         if (wide) { memcpy(buf, src, ret * 2); ((WCHAR *)buf)[ret] = 0; }
         else { memcpy(buf, src, ret); ((char *)buf)[ret] = 0; }
     }
     free(w);
-    return ret;
+    return wide ? ret : units(o->b, ret);
 }
 
 /* replaces the key's value, deletes the key (value NULL) or the section (key NULL) */

@@ -76,24 +76,46 @@ int SetWindowPos(void *hwnd, void *after, int x, int y, int cx, int cy, unsigned
     return 1;
 }
 
-/* GW_HWNDFIRST (0) and GW_HWNDNEXT (2) among the windows of the same level, topmost first */
+/* the window below w (w included) that a window manager marked with WM_STATE as a client, or 0 */
+static XID managed(XID w, XID state)
+{
+    XID root, parent, *kids = NULL, type = 0, r = 0;
+    unsigned long n, rest;
+    unsigned char *p = NULL;
+    unsigned m, i;
+    int fmt;
+    if (X.GetWindowProperty(dpy, w, state, 0, 0, 0, 0, &type, &fmt, &n, &rest, &p) == 0) { if (p) X.Free(p); if (type) return w; }
+    if (X.QueryTree(dpy, w, &root, &parent, &kids, &m) && kids) {
+        for (i = 0; i < m && !r; i++) r = managed(kids[i], state);
+        X.Free(kids);
+    }
+    return r;
+}
+
+/* the handle of a child of the root: the client window (first child) of Mono's whole window, which is the
+ * root's child itself or, under a window manager, the client inside its frame */
+static XID handle_of(XID top, XID state)
+{
+    XID root, parent, *kids = NULL, w = managed(top, state), r;
+    unsigned m;
+    r = w = w ? w : top;
+    if (X.QueryTree(dpy, w, &root, &parent, &kids, &m) && kids) { if (m) r = kids[0]; X.Free(kids); }
+    return r;
+}
+
+/* GW_HWNDFIRST (0) and GW_HWNDNEXT (2) among the top-level windows, topmost first */
 void *GetWindow(void *hwnd, int cmd)
 {
-    XID root, parent = 0, *kids = NULL, w, r = 0, *sub = NULL, d;
+    XID root, parent, *kids = NULL, *sub = NULL, h, prev = 0, r = 0, state;
     unsigned n = 0, m, i;
     pthread_mutex_lock(&x_lock);
-    if (display() && (cmd == 0 || cmd == 2)) {
-        w = whole((XID)hwnd);
-        if (X.QueryTree(dpy, w, &root, &parent, &sub, &m) && sub) X.Free(sub);
-        if (parent && X.QueryTree(dpy, parent, &root, &d, &kids, &n)) {
-            for (i = n; i-- > 0; )
-                if (cmd == 0 || (i + 1 < n && kids[i + 1] == w)) {
-                    r = kids[i];
-                    sub = NULL;
-                    if (X.QueryTree(dpy, r, &root, &d, &sub, &m) && sub) { if (m) r = sub[0]; X.Free(sub); }
-                    break;
-                }
-            if (kids) X.Free(kids);
+    if (display() && (cmd == 0 || cmd == 2) && X.QueryTree(dpy, (XID)hwnd, &root, &parent, &sub, &m)) {
+        if (sub) X.Free(sub);
+        state = X.InternAtom(dpy, "WM_STATE", 0);
+        if (X.QueryTree(dpy, root, &root, &parent, &kids, &n) && kids) {
+            for (i = n; i-- > 0; prev = h)
+                if ((h = handle_of(kids[i], state)) && (cmd == 0 || prev == (XID)hwnd)) { r = h; break; }
+            X.Free(kids);
         }
     }
     pthread_mutex_unlock(&x_lock);
