@@ -1,4 +1,5 @@
 using System;
+using System.Diagnostics;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
@@ -14,15 +15,17 @@ namespace ImageProcessing.Tests
         const double Focal = 600;
 
         // A board of 9x6 squares (8x5 inner corners) of 40 units, turned by the two angles and seen
-        // 900 units away by a pinhole camera with the given focal length and its centre in the middle.
-        static Bitmap Chessboard(double turnX, double turnY)
+        // 900 units away by a pinhole camera with the given focal length and its centre in the middle,
+        // whose lens moves each corner by the radial distortion k1 (r measured in focal lengths).
+        static Bitmap Chessboard(double turnX, double turnY, double k1 = 0)
         {
             Bitmap b = new Bitmap(640, 480, PixelFormat.Format24bppRgb);
             Func<double, double, PointF> project = (x, y) =>
             {
                 double x1 = x * Math.Cos(turnY), z1 = -x * Math.Sin(turnY);
                 double y2 = y * Math.Cos(turnX) - z1 * Math.Sin(turnX), z2 = y * Math.Sin(turnX) + z1 * Math.Cos(turnX) + 900;
-                return new PointF((float)(320 + Focal * x1 / z2), (float)(240 + Focal * y2 / z2));
+                double u = x1 / z2, v = y2 / z2, s = Focal * (1 + k1 * (u * u + v * v));
+                return new PointF((float)(320 + s * u), (float)(240 + s * v));
             };
             using (Graphics g = Graphics.FromImage(b))
             {
@@ -56,7 +59,7 @@ namespace ImageProcessing.Tests
             Directory.CreateDirectory(images);
             double[,] turns = { { 0.1, 0 }, { 0.4, 0 }, { -0.3, 0.2 }, { 0, 0.45 }, { 0.3, -0.35 }, { -0.35, -0.25 } };
             for (int i = 0; i < turns.GetLength(0); i++)
-                Chessboard(turns[i, 0], turns[i, 1]).Save(Path.Combine(images, "view" + i + ".jpg"), ImageFormat.Jpeg);
+                Chessboard(turns[i, 0], turns[i, 1], -1).Save(Path.Combine(images, "view" + i + ".jpg"), ImageFormat.Jpeg);
             string ini = Path.Combine(dir, "settings.ini");
             File.WriteAllText(ini, "[General]\nCameraCalibFile=\n");
 
@@ -78,6 +81,13 @@ namespace ImageProcessing.Tests
                 Assert.IsTrue(calibrator.Calibrate(original, undistorted));
                 Assert.IsTrue(calibrator.IsCalibrated);
                 Assert.AreEqual(new Size(640, 480), undistorted.Image.Size);
+                // The preview has the barrel distortion found taken out: the board's outer corners move out.
+                Bitmap a = (Bitmap)original.Image, b = (Bitmap)undistorted.Image;
+                int moved = 0;
+                for (int y = 0; y < 480; y += 2)
+                    for (int x = 0; x < 640; x += 2)
+                        if (Math.Abs(a.GetPixel(x, y).R - b.GetPixel(x, y).R) > 128) moved++;
+                Assert.Greater(moved, 500);
 
                 string calibFile = Path.Combine(dir, "CamCalibParams_CalibrationImages.txt");
                 Assert.AreEqual("CamCalibParams_CalibrationImages.txt", clsWinAPI.GetINIString(ini, "General", "CameraCalibFile", ""));
@@ -96,6 +106,29 @@ namespace ImageProcessing.Tests
                 calibrator.Dispose();
                 Directory.Delete(dir, true);
             }
+        }
+
+        // In a process of its own (the example's undistort job), which loads the saved calibration
+        // before GDI+ has read any image.
+        [Test]
+        public void UndistortsAJpegWithSavedParameters()
+        {
+            string dir = Path.Combine(Path.GetTempPath(), "ip-undistort-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            string ini = Path.Combine(dir, "settings.ini"), jpg = Path.Combine(dir, "view.jpg"), output = Path.Combine(dir, "undistorted.jpg");
+            File.WriteAllText(ini, "[General]\nCameraCalibFile=CamCalibParams_CalibrationImages.txt\n");
+            File.WriteAllText(Path.Combine(dir, "CamCalibParams_CalibrationImages.txt"), "%YAML:1.0\n---\n" +
+                "camera_matrix: !!opencv-matrix\n   rows: 3\n   cols: 3\n   dt: d\n   data: [ 600., 0., 320., 0., 600., 240., 0., 0., 1. ]\n" +
+                "distortion_coefficients: !!opencv-matrix\n   rows: 1\n   cols: 4\n   dt: d\n   data: [ -1., 0., 0., 0. ]\n");
+            Chessboard(0.2, 0.1, -1).Save(jpg, ImageFormat.Jpeg);
+            string example = Path.Combine(TestContext.CurrentContext.TestDirectory, "ImageProcessing.exe");
+            using (Process p = Process.Start(new ProcessStartInfo("mono", string.Format("\"{0}\" undistort \"{1}\" \"{2}\" \"{3}\"", example, ini, jpg, output)) { UseShellExecute = false }))
+            {
+                if (!p.WaitForExit(60000)) p.Kill();
+                Assert.AreEqual(0, p.ExitCode);
+            }
+            Assert.AreEqual(new Size(640, 480), Image.FromFile(output).Size);
+            Directory.Delete(dir, true);
         }
     }
 }

@@ -114,6 +114,33 @@ namespace ImageProcessing.Tests
         }
 
         [Test]
+        public void RegionOperationsChangeA32BitImageAsA24BitOne()
+        {
+            Rectangle r = new Rectangle(20, 10, 15, 12);
+            Action<clsBMP, clsBMP>[] ops = {
+                (img, b) => img.FillImage(Color.Red, r),
+                (img, b) => img.GrayFilter(r),
+                (img, b) => img.EdgeFilterX(2, r),
+                (img, b) => img.GetColorSum(r),
+                (img, b) => img.FillImage(b, r, 5, 3),
+                (img, b) => new clsBMP(img, r, b, r),
+            };
+            for (int i = 0; i < ops.Length; i++)
+            {
+                clsBMP[] results = new clsBMP[2];
+                foreach (PixelFormat format in new[] { PixelFormat.Format24bppRgb, PixelFormat.Format32bppArgb })
+                {
+                    clsBMP img = new clsBMP(Noise(50, 40, 7, format));
+                    ops[i](img, new clsBMP(Noise(50, 40, 8, format)));
+                    results[format == PixelFormat.Format24bppRgb ? 0 : 1] = img;
+                }
+                for (int y = 0; y < 40; y++)
+                    for (int x = 0; x < 50; x++)
+                        Assert.AreEqual(results[0].bitmap.GetPixel(x, y), results[1].bitmap.GetPixel(x, y), "operation {0} at ({1}, {2})", i, x, y);
+            }
+        }
+
+        [Test]
         public void FiltersBinarizeAndFindEdges()
         {
             // Left half 40, right half 200.

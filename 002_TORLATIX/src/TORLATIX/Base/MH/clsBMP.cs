@@ -18,11 +18,11 @@ namespace TORLATIX.Base.MH.CS
                 int x, y, p;
                 int w = region.Width;
                 int h = region.Height;
-                // Only the region is locked, so Scan0 points at the region's top-left pixel, the
+                // The whole image is locked and ptr starts at the region's top-left pixel, so the
                 // offsets start at 0 and rows are the locked data's stride apart.
-                BitmapData data = m_bitmap.LockBits(region, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
+                BitmapData data = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
                 int o = 0;
-                Byte* ptr = (byte*)(void*)data.Scan0;
+                Byte* ptr = (byte*)(void*)data.Scan0 + region.Y * data.Stride + region.X * m_bytePerPixel;
 
                 for (y = 0; y < h; y++)
                 {
@@ -221,11 +221,11 @@ namespace TORLATIX.Base.MH.CS
                 float n = ymax * xmax;
 
                 int q = 0;
-                // The region is locked, so the offsets are relative to its corner and xmin and
-                // ymin stay 0.
-                BitmapData data = m_bitmap.LockBits(region, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
+                // The whole image is locked and p starts at the region's corner, so the offsets
+                // are relative to that corner and xmin and ymin stay 0.
+                BitmapData data = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
                 int o = ymin * m_stride + xmin * m_bytePerPixel;
-                Byte* p = (byte*)(void*)data.Scan0;
+                Byte* p = (byte*)(void*)data.Scan0 + region.Y * data.Stride + region.X * m_bytePerPixel;
 
                 for (y = ymin; y < xmax; y++)
                 {

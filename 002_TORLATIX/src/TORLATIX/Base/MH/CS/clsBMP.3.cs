@@ -63,13 +63,13 @@ namespace TORLATIX.Base.MH.CS {
                 m_histMax = new int[m_bytePerPixel];
                 m_histTop = new int[m_bytePerPixel];
 
-                // All three bitmaps stay locked until the copy ends. Each Scan0 points at the
-                // first pixel of its locked rectangle, not at the first pixel of the whole bitmap.
+                // All three bitmaps are locked whole and stay locked until the copy ends. The
+                // input cursors start at the first pixel of each region.
                 BitmapData output = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height),
                     ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
                 m_stride = output.Stride;
-                BitmapData inputleft = imageleft.bitmap.LockBits(regionleft, ImageLockMode.ReadWrite, imageleft.bitmap.PixelFormat);
-                BitmapData inputright = imageright.bitmap.LockBits(regionright, ImageLockMode.ReadWrite, imageright.bitmap.PixelFormat);
+                BitmapData inputleft = imageleft.bitmap.LockBits(new Rectangle(0, 0, imageleft.width, imageleft.height), ImageLockMode.ReadWrite, imageleft.bitmap.PixelFormat);
+                BitmapData inputright = imageright.bitmap.LockBits(new Rectangle(0, 0, imageright.width, imageright.height), ImageLockMode.ReadWrite, imageright.bitmap.PixelFormat);
 
                 int x, y, xOut, xInLeft, xInRight;
                 int yInLeft = 0;
@@ -77,11 +77,11 @@ namespace TORLATIX.Base.MH.CS {
                 int yOut = 0;
 
                 unsafe {
-                    // The offsets below count bytes from each Scan0. Each row starts one stride
+                    // The offsets below count bytes from each cursor. Each row starts one stride
                     // further on, and each pixel one bytePerPixel further on.
                     byte* outputRGB = (byte*)(void*)output.Scan0;
-                    byte* inleftRGB = (byte*)(void*)inputleft.Scan0;
-                    byte* inrightRGB = (byte*)(void*)inputright.Scan0;
+                    byte* inleftRGB = (byte*)(void*)inputleft.Scan0 + regionleft.Y * inputleft.Stride + regionleft.X * imageleft.bytePerPixel;
+                    byte* inrightRGB = (byte*)(void*)inputright.Scan0 + regionright.Y * inputright.Stride + regionright.X * imageright.bytePerPixel;
 
                     int inleftBytesPerPixel = imageleft.bytePerPixel;
                     int inrightBytesPerPixel = imageright.bytePerPixel;
@@ -1292,13 +1292,13 @@ namespace TORLATIX.Base.MH.CS {
                 int height = srcregion.Height;
                 int width = srcregion.Width;
                 int x, y, index, outindex;
-                BitmapData output = m_bitmap.LockBits(destRegion, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
-                BitmapData inimage = srcImage.bitmap.LockBits(srcregion, ImageLockMode.ReadOnly, srcImage.bitmap.PixelFormat);
+                BitmapData output = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
+                BitmapData inimage = srcImage.bitmap.LockBits(new Rectangle(0, 0, srcImage.width, srcImage.height), ImageLockMode.ReadOnly, srcImage.bitmap.PixelFormat);
                 int outoffset = 0;
                 int inoffset = 0;
                 unsafe {
-                    byte* outRGB = (byte*)(void*)output.Scan0;
-                    byte* inRGB = (byte*)(void*)inimage.Scan0;
+                    byte* outRGB = (byte*)(void*)output.Scan0 + destRegion.Y * output.Stride + destRegion.X * m_bytePerPixel;
+                    byte* inRGB = (byte*)(void*)inimage.Scan0 + srcregion.Y * inimage.Stride + srcregion.X * srcBytePerPixel;
 
                     for (y = 0; y < height; y++) {
                         outindex = outoffset;

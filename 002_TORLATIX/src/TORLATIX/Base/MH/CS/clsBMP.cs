@@ -458,11 +458,11 @@ namespace TORLATIX.Base.MH.CS
 
 			  int k0;
 
-			  BitmapData bmpData = m_bitmap.LockBits(region, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
+			  BitmapData bmpData = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
 
 			  int rest = 0;
 
-			  byte* imagePointer1 = (byte*) bmpData.Scan0.ToPointer();
+			  byte* imagePointer1 = (byte*) bmpData.Scan0.ToPointer() + region.Y * bmpData.Stride + region.X * m_bytePerPixel;
 
 			  // Working in place is possible because each pixel reads only itself and the pixel to
 			  // its right, which has not been written yet in this left-to-right pass.
@@ -1233,10 +1233,10 @@ namespace TORLATIX.Base.MH.CS
 			  byte vale;
 			  int k2;
 
-			  BitmapData bmpData = m_bitmap.LockBits(region, ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
+			  BitmapData bmpData = m_bitmap.LockBits(new Rectangle(0, 0, m_width, m_height), ImageLockMode.ReadWrite, m_bitmap.PixelFormat);
 
 			  int k3 = ay*m_stride + ax * m_bytePerPixel;
-			  byte* imagePointer1 = (byte*) bmpData.Scan0.ToPointer();
+			  byte* imagePointer1 = (byte*) bmpData.Scan0.ToPointer() + region.Y * bmpData.Stride + region.X * m_bytePerPixel;
 			  for ( j = ay ; j < by; j ++)
 			  {
 				  k2 = k3;

@@ -221,6 +221,9 @@ namespace TORLATIX.Base.MH.CS
 			{
 				MessageBox.Show("INI-File not found: " + m_iniFile.FullName, "ValvaRia Pipe Assistant", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 			}
+			// Set even when the INI file was missing, because the matrices are already filled, and
+			// before the preview, which Undistort only corrects once calibrated.
+			m_isCalibrated = true;
 			// Reloads the first image so the preview shows it without the drawn corners.
 			m_img1 = cvlib.CvLoadImage(images[0].FullName, 1);
 			m_img2 = Undistort(m_img1);
@@ -231,8 +234,6 @@ namespace TORLATIX.Base.MH.CS
 			picUndistorted.SizeMode = PictureBoxSizeMode.Zoom;
 			picUndistorted.Refresh();
 			cvlib.CvReleaseMat(ref reproj_errs);
-			// Set even when the INI file was missing, because the matrices are already filled.
-			m_isCalibrated = true;
 			return true;
 		}
 
