@@ -75,7 +75,11 @@ Namespace Global.TORLATIX.Tech.Multimedia
             Dim oResult As New Bitmap(oSize.Width, oSize.Height)
             Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(oResult)
                 g.Clear(oBackColor)
-                g.DrawImage(oImage, rcDest, rcSource, GraphicsUnit.Pixel)
+                ' The part is cut out and drawn into rcDest: libgdiplus 6.1 draws a source rectangle
+                ' unscaled when one side keeps its size (a width-only reshape).
+                Using oPart As Bitmap = oImage.Clone(rcSource, oImage.PixelFormat)
+                    g.DrawImage(oPart, rcDest)
+                End Using
             End Using
             Return oResult
         End Function

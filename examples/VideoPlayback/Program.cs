@@ -56,6 +56,15 @@ static class Program
 			Show("Stop", player.ExecuteFunction(F.Stop, ""));
 			Wait(300);
 			Show("GetLGraphState", player.GetValue(F.GetLGraphState));
+			Show("Run after Stop", player.ExecuteFunction(F.Run, ""));
+			Wait(500);
+			Show("GetDStreamPos", player.GetValue(F.GetDStreamPos));
+			player.SetValue(F.SetDStreamPos, (double)player.GetValue(F.GetDStreamDuration) - 0.2);
+			Wait(800);
+			Show("Run after the end", player.ExecuteFunction(F.Run, ""));
+			Wait(500);
+			Show("GetDStreamPos", player.GetValue(F.GetDStreamPos));
+			Show("Stop", player.ExecuteFunction(F.Stop, ""));
 			player.SetValue(F.SetLBrightness, 20);
 			player.SetValue(F.SetDGamma, 1.5);
 			Show("ShowGraph", player.ExecuteFunction(F.ShowGraph, ""));

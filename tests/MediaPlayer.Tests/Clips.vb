@@ -1,7 +1,8 @@
 Imports System.IO
 
 ''' <summary>
-''' Short clips made with ffmpeg for the tests: a plain-coloured one and one with 16:15 pixels.
+''' Short clips made with ffmpeg for the tests: a plain-coloured one and one with 16:15 pixels
+''' (its left half white).
 ''' </summary>
 <SetUpFixture>
 Public Class Clips
@@ -15,7 +16,7 @@ Public Class Clips
         Folder = Path.Combine(Path.GetTempPath(), "MediaPlayerTests")
         Directory.CreateDirectory(Folder)
         Plain = Make("plain.avi", "")
-        Wide = Make("wide.avi", ",setsar=16/15")
+        Wide = Make("wide.avi", ",drawbox=w=80:h=120:c=white:t=fill,setsar=16/15")
     End Sub
 
     Private Shared Function Make(ByVal sName As String, ByVal sFilter As String) As String

@@ -48,6 +48,22 @@ Public Class GarlezaPlayerTests
     End Sub
 
     <Test>
+    Public Sub PlaysFromTheStartAfterStopAndAfterTheEnd()
+        m_oPlayer.PlayPause()
+        Clips.Pump(1)
+        m_oPlayer.Stop()
+        m_oPlayer.PlayPause()
+        Assert.That(m_oPlayer.CurrentPosition, [Is].LessThan(0.3))
+        m_oPlayer.CurrentPosition = 19.5
+        Clips.Pump(1.5)
+        Assert.That(m_oEvents, Has.Member("Finished"))
+        m_oPlayer.PlayPause()
+        Clips.Pump(0.5)
+        Assert.That(m_oPlayer.IsPlaying(), [Is].True)
+        Assert.That(m_oPlayer.CurrentPosition, [Is].InRange(0.2, 1))
+    End Sub
+
+    <Test>
     Public Sub Seeks()
         m_oPlayer.CurrentPosition = 8
         Assert.That(m_oPlayer.CurrentPosition, [Is].EqualTo(8).Within(0.05))

@@ -55,14 +55,6 @@ Public Class PlayerRuleTests
         Assert.That(clsAspectRatio.GetClipAspectRatio(Clips.Plain), [Is].EqualTo(1))
         Assert.That(clsAspectRatio.GetClipAspectRatio(Clips.Folder & "/none.avi"), [Is].EqualTo(0))
         Assert.That(clsAspectRatio.GetPictureAspectRatio(Clips.Folder & "/none.avi"), [Is].EqualTo(1))
-        ' A grab from the 16:15 clip comes out widened.
-        Using oForm As New Form, oPlayer As New UsrMediaPlayerDirectShow
-            oForm.Controls.Add(oPlayer)
-            oForm.Show()
-            oPlayer.MediaUrl = Clips.Wide
-            Assert.That(oPlayer.GrabPicture().Size, [Is].EqualTo(New Size(171, 120)))
-            oPlayer.DisposeVideoPlayer()
-        End Using
         ' Fitted into a square, the picture is centred on the background colour.
         Using oSource As New Bitmap(100, 50)
             Using g As Graphics = Graphics.FromImage(oSource)
@@ -71,6 +63,33 @@ Public Class PlayerRuleTests
             Dim oFit As Bitmap = CType(clsAspectRatio.ResizeImage(oSource, 1, New Size(100, 100), True, Color.Black, Rectangle.Empty), Bitmap)
             Assert.That(oFit.GetPixel(50, 10).ToArgb(), [Is].EqualTo(Color.Black.ToArgb()))
             Assert.That(oFit.GetPixel(50, 50).ToArgb(), [Is].EqualTo(Color.White.ToArgb()))
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub GrabsOfWidePixelsAreTheWholeFrameWidened()
+        ' ffmpeg's widening of the frame is the reference; both controls' grabs must show the same picture.
+        Dim sRef As String = IO.Path.Combine(Clips.Folder, "wide.png")
+        Process.Start(New ProcessStartInfo("ffmpeg", "-v error -y -i " & Clips.Wide & " -vf scale=iw*sar:ih -frames:v 1 " & sRef) With {.UseShellExecute = False}).WaitForExit()
+        Using oRef As New Bitmap(sRef)
+            For Each oPlayer As AbstractVideoUserControl In {New UsrMediaPlayerDirectShow, New UsrMediaPlayerGarleza}
+                Using oForm As New Form
+                    oForm.Controls.Add(oPlayer)
+                    oForm.Show()
+                    oPlayer.MediaUrl = Clips.Wide
+                    Dim oGrab As Bitmap = CType(oPlayer.GrabPicture(), Bitmap)
+                    oPlayer.DisposeVideoPlayer()
+                    Assert.That(oGrab.Size, [Is].EqualTo(New Size(171, 120)), oPlayer.GetType().Name)
+                    Dim dDiff As Double = 0
+                    For x As Integer = 0 To oGrab.Width - 1
+                        For y As Integer = 0 To oGrab.Height - 1 Step 10
+                            Dim a As Color = oGrab.GetPixel(x, y), b As Color = oRef.GetPixel(x * oRef.Width \ oGrab.Width, y)
+                            dDiff += (Math.Abs(CInt(a.R) - b.R) + Math.Abs(CInt(a.G) - b.G) + Math.Abs(CInt(a.B) - b.B)) / 3
+                        Next
+                    Next
+                    Assert.That(dDiff / (oGrab.Width * 12), [Is].LessThan(6), oPlayer.GetType().Name)
+                End Using
+            Next
         End Using
     End Sub
 End Class

@@ -95,6 +95,22 @@ namespace Video.Tests
 		}
 
 		[Test]
+		public void TheEngineHandsBackTheFileNameAsSet()
+		{
+			// Through part 010 as VideoPlayback reaches the engine; the input path's parameter.
+			string named = Path.Combine(dir, "Bäume été", "Straße \U0001F3A5.mpg");
+			Guid input = new Guid("0E53E8E4-F558-48e7-921D-106205BDF7D5");
+			Directory.CreateDirectory(Path.GetDirectoryName(named));
+			File.Copy(clip, named, true);
+			using (Garleza.AXPlayerControl control = Garleza.AXPlayerControl.LoadFromFile(Path.Combine(TestContext.CurrentContext.TestDirectory, "mpegplayer.dll")))
+			using (Garleza.ModuleConfig config = control.GetPlayerConfigInterface())
+			{
+				Assert.That(config.SetParamValue(ref input, named), Is.True);
+				Assert.That(config.GetParamValue(ref input, null), Is.EqualTo(named));
+			}
+		}
+
+		[Test]
 		public void GrabPictureWritesTheFrameAtThePositionInTheFormatOfTheExtension()
 		{
 			InitAndOpen();

@@ -74,12 +74,19 @@ static char *utf8(const uint16_t *w) { /* BSTR -> UTF-8 */
   s[o] = 0; return s;
 }
 
-static uint16_t *bstr(const char *s) { /* ASCII text -> BSTR (length prefix in bytes) */
-  size_t n = strlen(s);
+static uint16_t *bstr(const char *s) { /* UTF-8 text -> BSTR (length prefix in bytes) */
+  size_t n = strlen(s), o = 0;
   uint32_t *p = malloc(4 + 2 * n + 2);
   uint16_t *w = (uint16_t *)(p + 1);
-  *p = (uint32_t)(2 * n);
-  for (size_t i = 0; i <= n; i++) w[i] = (unsigned char)s[i];
+  for (const unsigned char *u = (const unsigned char *)s; *u;) {
+    uint32_t c = *u++;
+    int k = c >= 0xF0 ? 3 : c >= 0xE0 ? 2 : c >= 0xC0 ? 1 : 0;
+    if (k) c &= 0x3F >> k;
+    while (k-- > 0 && (*u & 0xC0) == 0x80) c = c << 6 | (*u++ & 63);
+    if (c >= 0x10000) { w[o++] = 0xD800 + ((c - 0x10000) >> 10); c = 0xDC00 + (c & 0x3FF); }
+    w[o++] = c;
+  }
+  w[o] = 0; *p = (uint32_t)(2 * o);
   return w;
 }
 
@@ -184,6 +191,7 @@ static int set_value(Engine *e, GUID *g, VARIANT *v) {
   case P_Run: case P_Pause: case P_Stop:
     if (!(ok = e->loaded)) break;
     set_state(e, p == P_Run ? ST_RUNNING : p == P_Pause ? ST_PAUSED : ST_STOPPED);
+    if (p == P_Stop) e->pos = 0; /* a stopped player starts again from the beginning */
     break;
   case P_Position:
     take_pos(e);
