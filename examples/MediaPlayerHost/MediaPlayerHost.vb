@@ -31,6 +31,8 @@ Module MediaPlayerHost
         AddHandler CType(oPlayer, ILayoutVideoPlayerControl).btnbtnFullSizeClick,
             Sub(sender, e) oForm.WindowState = If(oForm.WindowState = FormWindowState.Maximized, FormWindowState.Normal, FormWindowState.Maximized)
         AddHandler oPlayer.Finished, Sub(sender, e) Console.WriteLine("Finished")
+        AddHandler oPlayer.ControlMouseclick, Sub(sender, e) Console.WriteLine("Click " & e.Button.ToString() & " at " & e.X & "," & e.Y)
+        AddHandler oPlayer.ControlMouseDoubleclick, Sub(sender, e) Console.WriteLine("Double click " & e.Button.ToString() & " at " & e.X & "," & e.Y)
         AddHandler oForm.Shown, Sub(sender, e) oPlayer.MediaUrl = sFile
         AddHandler oForm.FormClosing, Sub(sender, e) oPlayer.DisposeVideoPlayer()
         Application.Run(oForm)

@@ -1,14 +1,18 @@
 // Stand-in for DirectShow's quartz.dll type library (the QuartzTypeLib COM interop), with only the
 // members that part 004's clsVideoPlayer calls. There is no DirectShow here: the filter graph keeps
 // its clock in managed code and asks Debian's ffprobe for a clip's streams, duration and size and
-// ffmpeg for the frame at the current position. No video window is drawn (a renderer is not rebuilt).
+// ffmpeg for the frame at the current position. The video window is a black child of its owner that hands its
+// mouse and keyboard messages on to the message drain; no picture is drawn in it (a renderer is not rebuilt).
 using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Diagnostics;
+using System.Drawing;
 using System.Globalization;
 using System.IO;
+using System.Reflection;
 using System.Runtime.InteropServices;
+using System.Windows.Forms;
 
 namespace QuartzTypeLib
 {
@@ -73,6 +77,34 @@ namespace QuartzTypeLib
     {
         public string Name { get; set; }
         public object Pins { get; set; }
+    }
+
+    /// <summary>The video renderer's window: a black child of the owner that posts the mouse and keyboard messages
+    /// made in it to the message drain with their parameters as made (client coordinates), as the renderer does
+    /// (Mono's PostMessage is its internal XplatUI.PostMessage).</summary>
+    class VideoWindow : Control
+    {
+        static readonly Type s_Msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
+        static readonly MethodInfo s_Post = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI").GetMethod("PostMessage",
+            BindingFlags.Static | BindingFlags.NonPublic, null, new[] { typeof(IntPtr), s_Msg, typeof(IntPtr), typeof(IntPtr) }, null);
+        readonly IVideoWindow m_oGraph;
+
+        internal VideoWindow(IVideoWindow oGraph)
+        {
+            m_oGraph = oGraph;
+            BackColor = Color.Black;
+            SetStyle(ControlStyles.Selectable, false);
+        }
+
+        protected override void WndProc(ref Message m)
+        {
+            // WM_MOUSEACTIVATE, the non-client mouse messages, keys and characters, the client mouse messages
+            int i = m.Msg;
+            if (m_oGraph.MessageDrain != 0 && (i == 0x21 || (i >= 0xA0 && i <= 0xA9) || (i >= 0x100 && i <= 0x107) || (i >= 0x200 && i <= 0x209)))
+                s_Post.Invoke(null, new object[] { new IntPtr(m_oGraph.MessageDrain), Enum.ToObject(s_Msg, i), m.WParam, m.LParam });
+            else
+                base.WndProc(ref m);
+        }
     }
 
     /// <summary>The filter graph manager: one object that the caller casts to each interface.</summary>
@@ -209,12 +241,37 @@ namespace QuartzTypeLib
             }
         }
 
+        VideoWindow m_oWindow;
         public int WindowStyle { get; set; }
-        public int Owner { get; set; }
         public int MessageDrain { get; set; }
-        public int Visible { get; set; }
         public int BorderColor { get; set; }
-        public void SetWindowPosition(int Left, int Top, int Width, int Height) { }
+
+        /// <summary>The video window becomes a child of the owner (and goes with Owner = 0).</summary>
+        public int Owner
+        {
+            get { return m_oWindow == null || m_oWindow.Parent == null ? 0 : m_oWindow.Parent.Handle.ToInt32(); }
+            set
+            {
+                if (m_oWindow != null) m_oWindow.Dispose();
+                m_oWindow = null;
+                Control oOwner = Control.FromHandle(new IntPtr(value));
+                if (oOwner == null) return;
+                m_oWindow = new VideoWindow(this);
+                oOwner.Controls.Add(m_oWindow);
+                m_oWindow.BringToFront();
+            }
+        }
+
+        public int Visible
+        {
+            get { return m_oWindow != null && m_oWindow.Visible ? -1 : 0; }
+            set { if (m_oWindow != null) m_oWindow.Visible = value != 0; }
+        }
+
+        public void SetWindowPosition(int Left, int Top, int Width, int Height)
+        {
+            if (m_oWindow != null) m_oWindow.Bounds = new Rectangle(Left, Top, Width, Height);
+        }
 
         void CheckRendered()
         {

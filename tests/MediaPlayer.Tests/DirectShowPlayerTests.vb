@@ -136,6 +136,11 @@ Public Class DirectShowPlayerTests
     End Sub
 
     <Test>
+    Public Sub ClicksOnTheVideoReachTheHost()
+        Assert.That(Clips.ClickVideo(m_oPlayer), [Is].EqualTo({"Click Left 100,80", "Click Right 200,120", "Click Left 150,60", "Double Left 150,60", "Click Left 150,60"}))
+    End Sub
+
+    <Test>
     Public Sub HidesTheControlBar()
         m_oPlayer.CtlBarVisible = False
         Assert.That(Clips.Child(m_oPlayer, "PicBackgroungVideoArea").Size, [Is].EqualTo(m_oPlayer.Size))

@@ -116,6 +116,11 @@ Public Class GarlezaPlayerTests
     End Sub
 
     <Test>
+    Public Sub ClicksOnTheVideoReachTheHost()
+        Assert.That(Clips.ClickVideo(m_oPlayer), [Is].EqualTo({"Click Left 100,80", "Click Right 200,120", "Click Left 150,60", "Double Left 150,60", "Click Left 150,60"}))
+    End Sub
+
+    <Test>
     Public Sub RaisesFinishedAtTheEnd()
         m_oPlayer.CurrentPosition = 19.5
         m_oPlayer.PlayPause()

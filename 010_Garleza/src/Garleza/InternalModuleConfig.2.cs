@@ -29,7 +29,8 @@ namespace Garleza
 		public override unsafe bool SetParamValue(ref Guid paramID, object value)
 		{
 			byte* variant = stackalloc byte[Module.VariantSize];
-			Marshal.GetNativeVariantForObject(value, (IntPtr)variant);
+			// A window handle goes as the integer it is (Mono would wrap an IntPtr as VT_DISPATCH).
+			Marshal.GetNativeVariantForObject(value is IntPtr ? (object)((IntPtr)value).ToInt32() : value, (IntPtr)variant);
 			fixed (Guid* pID = &paramID)
 			{
 				int hr = m_pModuleConfig->SetParamValue((_GUID*)pID, variant);

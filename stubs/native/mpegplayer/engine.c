@@ -55,7 +55,9 @@ typedef struct Engine {
   int loaded, state, width, height;
   double pos, duration, aspect_x, aspect_y;
   double since; /* when pos was last taken */
+  void *win; /* the video window in the given window (window.c) */
 } Engine;
+void video_window(void **state, unsigned long given, int shown);
 
 static double now(void) { struct timespec t; clock_gettime(CLOCK_MONOTONIC, &t); return t.tv_sec + t.tv_nsec / 1e9; }
 static double num(const VARIANT *v) { return v->vt == VT_R8 ? v->d : v->vt == VT_EMPTY ? 0 : v->l; }
@@ -169,6 +171,7 @@ static unsigned release(Engine *e) {
   if (--e->refs > 0) return e->refs;
   pthread_mutex_lock(&e->mx); e->quit = 1; pthread_mutex_unlock(&e->mx);
   pthread_join(e->clock, NULL);
+  video_window(&e->win, 0, 0);
   for (int i = 0; i < P_COUNT; i++) if (e->vals[i].vt == VT_BSTR) free(e->vals[i].p);
   pthread_mutex_destroy(&e->mx);
   free(e);
@@ -210,6 +213,7 @@ static int set_value(Engine *e, GUID *g, VARIANT *v) {
     if (s) { e->vals[p].p = s; s = NULL; }
   }
   free(s);
+  video_window(&e->win, e->vals[P_ParentWindow].vt == VT_I4 ? (uint32_t)e->vals[P_ParentWindow].l : 0, e->loaded);
   pthread_mutex_unlock(&e->mx);
   return ok ? 0 : E_FAIL;
 }
