@@ -2,7 +2,7 @@
 // operation and saves the result (JPG, BMP or PNG by the output's extension).
 //   ImageProcessing.exe <operation> <input> <output> [managed]
 //   ImageProcessing.exe calibrate <ini file> <output>      (asks for the folder of chessboard *.jpg)
-//   ImageProcessing.exe undistort <ini file> <input> <output>   (with the calibration the INI file names)
+//   ImageProcessing.exe undistort <ini file> <input> <output> [show]   (with the calibration the INI file names)
 //   ImageProcessing.exe translate <folder of .lng files> <language>
 //   ImageProcessing.exe cpu
 using System;
@@ -21,7 +21,7 @@ static class Program
         clsBMP.Init();
         if (args[0] == "cpu") { Console.WriteLine(clsBMP.GetCPUtype()); return; }
         if (args[0] == "calibrate") { Calibrate(args[1], args[2]); return; }
-        if (args[0] == "undistort") { Undistort(args[1], args[2], args[3]); return; }
+        if (args[0] == "undistort") { Undistort(args[1], args[2], args[3], args.Length > 4 && args[4] == "show"); return; }
         if (args[0] == "translate") { Translate(args[1], args[2]); return; }
         clsBMP.USEIPP = args.Length < 4 || args[3] != "managed";
         clsBMP img = new clsBMP(args[1]);
@@ -105,14 +105,22 @@ static class Program
         Application.Run(form);
     }
 
-    // Loads the calibration saved by calibrate (the INI file's CameraCalibFile) and undistorts an image with it.
-    static void Undistort(string iniFile, string input, string output)
+    // Loads the calibration saved by calibrate (the INI file's CameraCalibFile) and undistorts an image with it;
+    // with show, the result is shown in a window that a click closes.
+    static void Undistort(string iniFile, string input, string output, bool show)
     {
         string dir = Path.GetDirectoryName(Path.GetFullPath(iniFile));
         string calibFile = Path.Combine(dir, clsWinAPI.GetINIString(iniFile, "General", "CameraCalibFile", ""));
         clsCameraCalibrator calibrator = new clsCameraCalibrator(new FileInfo(iniFile), new FileInfo(calibFile), new DirectoryInfo(dir));
         Console.WriteLine("calibrated: " + calibrator.IsCalibrated);
-        Save(new clsBMP(calibrator.Undistort(new clsBMP(input).bitmap)), output);
+        Bitmap undistorted = calibrator.Undistort(new clsBMP(input).bitmap);
+        Save(new clsBMP(undistorted), output);
+        if (!show) return;
+        Form form = new Form { Width = undistorted.Width + 20, Height = undistorted.Height + 40, Text = "Undistorted" };
+        PictureBox picture = new PictureBox { Dock = DockStyle.Fill, Image = undistorted };
+        picture.Click += delegate { form.Close(); };
+        form.Controls.Add(picture);
+        Application.Run(form);
     }
 
     // Translates a small form (frmMain, panel1.btnOk) with the .lng files of a folder and shows it.

@@ -274,7 +274,13 @@ public partial class clsIPP
     public static void Crop(Bitmap src, ref Bitmap dst, Rectangle area)
     {
         dst = new Bitmap(area.Width, area.Height, src.PixelFormat);
-        FillImage(src, dst, area, 0, 0);
+        BitmapData sd, dd;
+        byte[] s = Get(src, out sd), p = Get(dst, out dd);
+        int bpp = Bpp(src);
+        for (int j = 0; j < area.Height; j++)
+            Array.Copy(s, (area.Y + j) * sd.Stride + area.X * bpp, p, j * dd.Stride, area.Width * bpp);
+        Put(dst, dd, p);
+        src.UnlockBits(sd);
     }
 
     // Copies the first three bytes of each pixel of srcregion in src to (x, y) in dst.

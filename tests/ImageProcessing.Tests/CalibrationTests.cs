@@ -108,8 +108,9 @@ namespace ImageProcessing.Tests
             }
         }
 
-        // In a process of its own (the example's undistort job), which loads the saved calibration
-        // before GDI+ has read any image.
+        // In processes of their own (the example's undistort job), which load the saved calibration
+        // before GDI+ has read any image and before Windows Forms has started: with no display, and
+        // with a display where the result is then shown in a window, which a click closes.
         [Test]
         public void UndistortsAJpegWithSavedParameters()
         {
@@ -122,12 +123,22 @@ namespace ImageProcessing.Tests
                 "distortion_coefficients: !!opencv-matrix\n   rows: 1\n   cols: 4\n   dt: d\n   data: [ -1., 0., 0., 0. ]\n");
             Chessboard(0.2, 0.1, -1).Save(jpg, ImageFormat.Jpeg);
             string example = Path.Combine(TestContext.CurrentContext.TestDirectory, "ImageProcessing.exe");
-            using (Process p = Process.Start(new ProcessStartInfo("mono", string.Format("\"{0}\" undistort \"{1}\" \"{2}\" \"{3}\"", example, ini, jpg, output)) { UseShellExecute = false }))
+            foreach (string show in new[] { "", "show" })
             {
-                if (!p.WaitForExit(60000)) p.Kill();
-                Assert.AreEqual(0, p.ExitCode);
+                ProcessStartInfo start = new ProcessStartInfo("mono", string.Format("\"{0}\" undistort \"{1}\" \"{2}\" \"{3}\" {4}", example, ini, jpg, output, show)) { UseShellExecute = false };
+                if (show == "") start.EnvironmentVariables.Remove("DISPLAY");
+                using (Process p = Process.Start(start))
+                {
+                    if (show != "")
+                    {
+                        Process xdotool = Process.Start(new ProcessStartInfo("xdotool", "search --sync --onlyvisible --name ^Undistorted$ mousemove --window %1 100 100 click 1") { UseShellExecute = false });
+                        if (!xdotool.WaitForExit(60000)) xdotool.Kill();
+                    }
+                    if (!p.WaitForExit(60000)) p.Kill();
+                    Assert.AreEqual(0, p.ExitCode, show);
+                }
+                Assert.AreEqual(new Size(640, 480), Image.FromFile(output).Size);
             }
-            Assert.AreEqual(new Size(640, 480), Image.FromFile(output).Size);
             Directory.Delete(dir, true);
         }
     }

@@ -141,6 +141,22 @@ namespace ImageProcessing.Tests
         }
 
         [Test]
+        public void CopyOfAnAreaThroughIppKeepsEveryByteOfEachPixel()
+        {
+            foreach (PixelFormat format in new[] { PixelFormat.Format24bppRgb, PixelFormat.Format32bppArgb })
+            {
+                clsBMP img = new clsBMP(Noise(50, 40, 7, format));
+                clsBMP cloned = new clsBMP(img, new Rectangle(10, 10, 30, 20));
+                clsBMP.USEIPP = true;
+                clsBMP cropped = new clsBMP(img, new Rectangle(10, 10, 30, 20));
+                for (int y = 0; y < 20; y++)
+                    for (int x = 0; x < 30; x++)
+                        Assert.AreEqual(cloned.bitmap.GetPixel(x, y), cropped.bitmap.GetPixel(x, y), "{0} at ({1}, {2})", format, x, y);
+                clsBMP.USEIPP = false;
+            }
+        }
+
+        [Test]
         public void FiltersBinarizeAndFindEdges()
         {
             // Left half 40, right half 200.
