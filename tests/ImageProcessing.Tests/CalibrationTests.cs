@@ -116,7 +116,7 @@ namespace ImageProcessing.Tests
         {
             string dir = Path.Combine(Path.GetTempPath(), "ip-undistort-" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(dir);
-            string ini = Path.Combine(dir, "settings.ini"), jpg = Path.Combine(dir, "view.jpg"), output = Path.Combine(dir, "undistorted.jpg");
+            string ini = Path.Combine(dir, "settings.ini"), jpg = Path.Combine(dir, "view.jpg");
             File.WriteAllText(ini, "[General]\nCameraCalibFile=CamCalibParams_CalibrationImages.txt\n");
             File.WriteAllText(Path.Combine(dir, "CamCalibParams_CalibrationImages.txt"), "%YAML:1.0\n---\n" +
                 "camera_matrix: !!opencv-matrix\n   rows: 3\n   cols: 3\n   dt: d\n   data: [ 600., 0., 320., 0., 600., 240., 0., 0., 1. ]\n" +
@@ -125,6 +125,7 @@ namespace ImageProcessing.Tests
             string example = Path.Combine(TestContext.CurrentContext.TestDirectory, "ImageProcessing.exe");
             foreach (string show in new[] { "", "show" })
             {
+                string output = Path.Combine(dir, "undistorted" + show + ".jpg");
                 ProcessStartInfo start = new ProcessStartInfo("mono", string.Format("\"{0}\" undistort \"{1}\" \"{2}\" \"{3}\" {4}", example, ini, jpg, output, show)) { UseShellExecute = false };
                 if (show == "") start.EnvironmentVariables.Remove("DISPLAY");
                 using (Process p = Process.Start(start))
