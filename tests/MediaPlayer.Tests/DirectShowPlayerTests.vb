@@ -2,43 +2,20 @@ Imports System.Drawing.Imaging
 Imports System.IO
 Imports TORLATIX.Graphics.Video.MediaPlayer
 
+''' <summary>Lets a test send the control a window message, as Windows would.</summary>
+Public Class WheelPlayer
+    Inherits UsrMediaPlayerDirectShow
+    Public Sub Send(ByVal iMsg As Integer, ByVal iWParam As Integer)
+        WndProc(Message.Create(Handle, iMsg, New IntPtr(iWParam), IntPtr.Zero))
+    End Sub
+End Class
+
 ''' <summary>
 ''' The DirectShow player control in a host form, one test a job.
 ''' </summary>
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class DirectShowPlayerTests
-    Private m_oForm As Form
-    Private m_oPlayer As WheelPlayer
-    Private m_oEvents As List(Of String)
-
-    ''' <summary>Lets a test send the control a window message, as Windows would.</summary>
-    Public Class WheelPlayer
-        Inherits UsrMediaPlayerDirectShow
-        Public Sub Send(ByVal iMsg As Integer, ByVal iWParam As Integer)
-            WndProc(Message.Create(Handle, iMsg, New IntPtr(iWParam), IntPtr.Zero))
-        End Sub
-    End Class
-
-    <SetUp>
-    Public Sub Open()
-        m_oEvents = New List(Of String)
-        m_oForm = New Form With {.ClientSize = New Size(400, 340)}
-        m_oPlayer = New WheelPlayer With {.Dock = DockStyle.Fill}
-        m_oForm.Controls.Add(m_oPlayer)
-        m_oForm.Show()
-        AddHandler m_oPlayer.Run, Sub(s, e) m_oEvents.Add("Run")
-        AddHandler m_oPlayer.Paused, Sub(s, e) m_oEvents.Add("Paused")
-        AddHandler m_oPlayer.Stoped, Sub(s, e) m_oEvents.Add("Stoped")
-        AddHandler m_oPlayer.Finished, Sub(s, e) m_oEvents.Add("Finished")
-        AddHandler m_oPlayer.ControlMouseWheel, Sub(s, e) m_oEvents.Add("Wheel " & e.Delta)
-        m_oPlayer.MediaUrl = Clips.Plain
-    End Sub
-
-    <TearDown>
-    Public Sub Close()
-        m_oPlayer.DisposeVideoPlayer()
-        m_oForm.Dispose()
-    End Sub
+    Inherits PlayerTests(Of WheelPlayer)
 
     <Test>
     Public Sub PlaysPausesAndResumesWherePaused()
@@ -85,17 +62,6 @@ Public Class DirectShowPlayerTests
     End Sub
 
     <Test>
-    Public Sub SpeedIncreasePlaysThatManyTimesFaster()
-        m_oPlayer.PlayPause()
-        Assert.That(m_oPlayer.SpeedIncrease(), [Is].True)
-        Assert.That(m_oPlayer.SpeedIncrease(), [Is].True)
-        Dim dStart As Double = m_oPlayer.CurrentPosition
-        Clips.Pump(2)
-        Assert.That(Clips.Child(m_oPlayer, "lbSpeed").Text, [Is].EqualTo("x 3.0"))
-        Assert.That(m_oPlayer.CurrentPosition - dStart, [Is].InRange(4.0, 8.0))
-    End Sub
-
-    <Test>
     Public Sub GrabsTheFrameAtThePosition()
         m_oPlayer.CurrentPosition = 5
         Dim oImage As Bitmap = CType(m_oPlayer.GrabPicture(), Bitmap)
@@ -118,26 +84,6 @@ Public Class DirectShowPlayerTests
         Dim sGraph As String = m_oPlayer.GetFilterGraph()
         StringAssert.StartsWith("Filter Name ->plain.avi" & vbCrLf & "Pin Name -> ", sGraph)
         Assert.That(m_oPlayer.GetCurrentFilterGraph(), [Is].EqualTo(sGraph))
-    End Sub
-
-    <Test>
-    Public Sub TurnsAudioOffAndOn()
-        Assert.That(m_oPlayer.AudioEnable(), [Is].False)
-        Assert.That(m_oPlayer.AudioEnable(), [Is].True)
-    End Sub
-
-    <Test>
-    Public Sub RaisesFinishedAtTheEnd()
-        m_oPlayer.CurrentPosition = 19.5
-        m_oPlayer.PlayPause()
-        Clips.Pump(1)
-        Assert.That(m_oEvents, Has.Member("Finished"))
-        Assert.That(m_oPlayer.IsPlaying(), [Is].False)
-    End Sub
-
-    <Test>
-    Public Sub ClicksOnTheVideoReachTheHost()
-        Assert.That(Clips.ClickVideo(m_oPlayer), [Is].EqualTo({"Click Left 100,80", "Click Right 200,120", "Click Left 150,60", "Double Left 150,60", "Click Left 150,60"}))
     End Sub
 
     <Test>
