@@ -115,7 +115,7 @@ namespace TORLATIX.Base.MH.CS {
 
                                 //right image
                             }
-                            else {
+                            else if (y < regionright.Height) {
                                 outputRGB[xOut + 0] = inrightRGB[xInRight + 0];
                                 outputRGB[xOut + 1] = inrightRGB[xInRight + 1];
                                 outputRGB[xOut + 2] = inrightRGB[xInRight + 2];
@@ -1031,12 +1031,12 @@ namespace TORLATIX.Base.MH.CS {
                 }
             }
             if (notranslation) {
-                // With actualwidth equal to offsetBegin, the fade can be no wider than the
+                // The fade can be no wider than the
                 // overlap, or than the part of the overlap after the first translated column.
-                normparam = Math.Min(normparam, (actualwidth - offsetBegin) + imageRightOverlap);
+                normparam = Math.Min(normparam, imageRightOverlap);
             }
             else {
-                normparam = Math.Min(normparam, (actualwidth - offsetBegin) + imageRightOverlap - translations);
+                normparam = Math.Min(normparam, imageRightOverlap - translations);
             }
 
 
