@@ -79,8 +79,8 @@ namespace TORLATIX.Base.MH.CS
 		}
 
 		/// <summary>
-		/// Returns false when the folder dialog is cancelled or when no image yields a complete
-		/// chessboard. Otherwise it stores the parameters and shows the first image beside its
+		/// Returns false when the folder dialog is cancelled, when no image yields a complete
+		/// chessboard or when the calibration fails. Otherwise it stores the parameters and shows the first image beside its
 		/// undistorted version.
 		/// </summary>
 		public bool Calibrate(PictureBox picOriginal, PictureBox picUndistorted)
@@ -189,7 +189,12 @@ namespace TORLATIX.Base.MH.CS
 			int flags = cvlib.CV_CALIB_FIX_PRINCIPAL_POINT;
 			// The image size comes from the last image loaded, so all calibration images are
 			// expected to share one size.
-			DoCoreCalibration(image_points, new CvSize(m_img1.width, m_img1.height), boardSize, 1.0f, 1.0f, flags, out reproj_errs, out avg_err, nSuccessful);
+			if (!DoCoreCalibration(image_points, new CvSize(m_img1.width, m_img1.height), boardSize, 1.0f, 1.0f, flags, out reproj_errs, out avg_err, nSuccessful))
+			{
+				cvlib.CvReleaseMat(ref reproj_errs);
+				m_isCalibrated = false;
+				return false;
+			}
 			if (m_iniFile.Exists)
 			{
 				string calibFile = "CamCalibParams_" + di.Name + ".txt";
