@@ -427,7 +427,7 @@ namespace TORLATIX.Base.MH.CS
                 // On the IPP path the decoder already scaled the image, so a resize runs only on
                 // the plain GDI+ path and only when a factor other than original size was asked
                 // for.
-                if (!USEIPP && scalefactor != enmLoadScaleFactor.ORIGINALSIZE)
+                if (!(USEIPP && extension == ".JPG") && scalefactor != enmLoadScaleFactor.ORIGINALSIZE)
                 {
                     // This is a rounded-up division, so no edge pixels are lost. For example,
                     // width 1001 with factor 4 gives (1001 + 3) / 4 = 251. The enum value itself
