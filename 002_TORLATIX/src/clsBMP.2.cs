@@ -24,8 +24,8 @@ public partial class clsBMP : IDisposable
 
             int gradX = 0, gradY = 0, grad;
 
-            byte[] bufGradX = new byte[m_height * m_stride];
-            byte[] bufGradY = new byte[m_height * m_stride];
+            int[] bufGradX = new int[m_height * m_stride];
+            int[] bufGradY = new int[m_height * m_stride];
             byte[] buf = new byte[m_height * m_stride];
             // Byte offsets of the 3x3 neighbours in row-major kernel order: entries 0..2 are the
             // +stride row, 3..5 the current row, 6..8 the -stride row.
@@ -63,10 +63,10 @@ public partial class clsBMP : IDisposable
                     grad = (int)Math.Sqrt(gradX * gradX + gradY * gradY);
                     if (grad > 255) { grad = 255; }
 
-                    // The byte casts keep only the low 8 bits of each signed gradient, so the
-                    // direction in the second pass is taken from these truncated values.
-                    bufGradX[index] = (byte)gradX;
-                    bufGradY[index] = (byte)gradY;
+                    // The signed gradients are kept whole, so the direction in the second pass
+                    // is taken from these full values.
+                    bufGradX[index] = gradX;
+                    bufGradY[index] = gradY;
                     buf[index] = (byte)grad;
 
                     // The accumulators are reset per pixel because they use +=; without this each
@@ -511,6 +511,7 @@ public partial class clsBMP : IDisposable
                 index = offset;
                 for (i = 0; i < m_width; i++)
                 {
+                    max = 0;
                     for (k = 0; k < size_se; ++k)
                     {
                         x = index + vset[k, 3];
@@ -605,6 +606,7 @@ public partial class clsBMP : IDisposable
                 index = offset;
                 for (i = 0; i < m_width; i++)
                 {
+                    min = 255 * 10;
                     for (k = 0; k < size_se; ++k)
                     {
                         x = index + vset[k, 3];
@@ -745,8 +747,10 @@ public partial class clsBMP : IDisposable
         else
         {
             // GDI+ decodes the whole file just to read its dimensions.
-            Bitmap b = new System.Drawing.Bitmap(filename);
-            return new Size(b.Width, b.Height);
+            using (Bitmap b = new System.Drawing.Bitmap(filename))
+            {
+                return new Size(b.Width, b.Height);
+            }
         }
     }
 
