@@ -746,7 +746,7 @@ public class Win32 {
   /// </summary>
   [DllImport("winmm.dll", CharSet = CharSet.Auto)]
   [SuppressUnmanagedCodeSecurity]
-  [return: MarshalAsAttribute(UnmanagedType.U4)]
+  [return: MarshalAsAttribute(UnmanagedType.SysUInt)]
   public static extern IntPtr timeBeginPeriod([InAttribute()] [MarshalAsAttribute(UnmanagedType.U4)] uint period);
 
   /// <summary>
@@ -878,11 +878,10 @@ public class Win32 {
                                       [InAttribute(), OutAttribute()] [MarshalAsAttribute(UnmanagedType.LPTStr)] StringBuilder lparam);
 
   /// <summary>
-  /// CoreDll.dll is the Windows CE system library; it does not exist on desktop Windows, so calling
-  /// this there throws DllNotFoundException.
+  /// kernel32.dll provides CreateProcess on desktop Windows.
   /// </summary>
   [SuppressUnmanagedCodeSecurity]
-  [DllImport("CoreDll.DLL", CharSet = CharSet.Auto)]
+  [DllImport("kernel32.dll", CharSet = CharSet.Auto)]
   [return: MarshalAsAttribute(UnmanagedType.I4)]
     // creates an instance of a .exe that will run
     public static extern int CreateProcess([InAttribute()] [MarshalAsAttribute(UnmanagedType.LPTStr)] string imageName,
@@ -898,12 +897,12 @@ public class Win32 {
                                       [InAttribute(), OutAttribute()] Win32.ProcessInfo pi);
 
   /// <summary>
-  /// This import also targets CoreDll.dll; on desktop Windows use Marshal.GetLastWin32Error after
-  /// an import declared with SetLastError.
+  /// This import targets kernel32.dll; the runtime may overwrite the last error between calls, so
+  /// prefer Marshal.GetLastWin32Error after an import declared with SetLastError.
   /// </summary>
   [SuppressUnmanagedCodeSecurity]
-  [DllImport("CoreDll.dll", CharSet = CharSet.Auto)]
-  [return: MarshalAsAttribute(UnmanagedType.U2)]
+  [DllImport("kernel32.dll", CharSet = CharSet.Auto)]
+  [return: MarshalAsAttribute(UnmanagedType.I4)]
     // gets the error code indicating why a function has failed
     public static extern int GetLastError();
 

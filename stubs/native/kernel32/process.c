@@ -1,6 +1,6 @@
-/* Stand-in for CreateProcess of Windows CE's CoreDll: starts the program imageName with the arguments in
+/* Stand-in for kernel32's CreateProcess: starts the program imageName with the arguments in
  * cmdLine (split at blanks, "..." kept together) and fills PROCESS_INFORMATION with the process id, which
- * also serves as its handle. The start-up block and the other parameters are ignored, as on Windows CE. */
+ * also serves as its handle. The start-up block and the other parameters are ignored. */
 #include <spawn.h>
 #include <stdlib.h>
 #include <string.h>
