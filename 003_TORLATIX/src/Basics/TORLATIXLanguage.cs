@@ -706,7 +706,7 @@ namespace TORLATIX.Basics
 			m_oIsoCode.Add (eLanguages.lngQATAR,       new ISOLanguage ("QATAR",		"en-QA",	eLanguages.lngQATAR));
 			// The ISO strings are kept exactly as listed, so GetISOLanguage returns them
 			// unchanged.
-			m_oIsoCode.Add (eLanguages.lngROMANIA,     new ISOLanguage ("ROMANIA",		"ro_RO",	eLanguages.lngROMANIA));
+			m_oIsoCode.Add (eLanguages.lngROMANIA,     new ISOLanguage ("ROMANIA",		"ro-RO",	eLanguages.lngROMANIA));
 			m_oIsoCode.Add (eLanguages.lngRUSSIA,      new ISOLanguage ("RUSSIA",		"ru-RU",	eLanguages.lngRUSSIA));
 			m_oIsoCode.Add (eLanguages.lngSAUDIARABIA, new ISOLanguage ("SAUDIARABIA",	"en-SA",	eLanguages.lngSAUDIARABIA));
 			m_oIsoCode.Add (eLanguages.lngSINGAPORE,   new ISOLanguage ("SINGAPORE",	"zh-SG",	eLanguages.lngSINGAPORE));
