@@ -102,7 +102,7 @@ namespace TORLATIX.DebugUtilities
       data[2] = (byte)(Indent & 0xFF);
       data[3] = 0;
 
-      Encoding.Default.GetBytes( toSend, 0, (int)(buffersize), data, 4 );
+      Encoding.Default.GetBytes( toSend, 0, toSend.Length, data, 4 );
 
       return SendData( data );
     }
@@ -118,7 +118,7 @@ namespace TORLATIX.DebugUtilities
       data[1] = 0;
       data[2] = (byte)(ValueNo & 0xFF);
 
-      Encoding.Default.GetBytes( toSend, 0, (int)(buffersize), data, 3 );
+      Encoding.Default.GetBytes( toSend, 0, toSend.Length, data, 3 );
 
       return SendData( data );
     }
@@ -168,19 +168,20 @@ namespace TORLATIX.DebugUtilities
     #region PRIVATE METHODS
 
     /// <summary>
-    /// Handles are closed but not reset to -1, so a later send writes to a closed handle once and
-    /// then reconnects after the failure.
+    /// Handles are closed and reset to -1, so a later send reconnects.
     /// </summary>
     private static void Close()
     {
       if( hInputSlot != (IntPtr)(-1) )
       {
         Win32Com.CloseHandle( hInputSlot );
+        hInputSlot = (IntPtr)(-1);
       }
 
       if( hOutputSlot != (IntPtr)(-1) )
       {
         Win32Com.CloseHandle( hOutputSlot );
+        hOutputSlot = (IntPtr)(-1);
       }
     }
 
