@@ -728,7 +728,7 @@ namespace TORLATIX.Multimedia.Video
 				lblPlaybackRate.Text  = m_fPlaybackRate.ToString("0.0");
 				
 				// For example, a 16:9 stream has a ratio of 1.777… and maps to 177.
-				sliAspectRatio.Value  = (int)(m_fAspectRatio * coVideoAspectFak);
+				sliAspectRatio.Value  = Math.Max(sliAspectRatio.Minimum, Math.Min(sliAspectRatio.Maximum, (int)(m_fAspectRatio * coVideoAspectFak)));
 				lblAspectRatio.Text   = m_fAspectRatio.ToString("0.00");
 				
 				sliVolume.Value       = m_iVolume;
@@ -781,7 +781,7 @@ namespace TORLATIX.Multimedia.Video
 				// The aspect "default" is the X/Y pair read when the dialog loaded, not a fixed
 				// constant.
 				m_fAspectRatio        = m_fVideoAspectY != 0 ? m_fVideoAspectX / m_fVideoAspectY : 0;
-				sliAspectRatio.Value  = (int)(m_fAspectRatio * coVideoAspectFak);
+				sliAspectRatio.Value  = Math.Max(sliAspectRatio.Minimum, Math.Min(sliAspectRatio.Maximum, (int)(m_fAspectRatio * coVideoAspectFak)));
 				lblAspectRatio.Text   = m_fAspectRatio.ToString("0.00");
 				m_oPlayer.SetValue(VideoPlayback.eVPFuncID.SetDAspectX, m_fVideoAspectX);
 				m_oPlayer.SetValue(VideoPlayback.eVPFuncID.SetDAspectY, m_fVideoAspectY);
