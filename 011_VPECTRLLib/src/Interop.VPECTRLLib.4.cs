@@ -33,7 +33,7 @@ namespace VPECTRLLib
 		/// </summary>
 		[DispId(3)]
 		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
-		void RequestPrint([In()] int Action, out int ResultingAction);
+		void RequestPrint([In()] int Action, ref int ResultingAction);
 		
 		/// <summary>
 		/// Called once per page before that page prints; the value written to ResultingAction goes
@@ -41,7 +41,7 @@ namespace VPECTRLLib
 		/// </summary>
 		[DispId(4)]
 		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
-		void BeforePrintNewPage([In()] int page, out int ResultingAction);
+		void BeforePrintNewPage([In()] int page, ref int ResultingAction);
 		
 		[DispId(5)]
 		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
@@ -69,7 +69,7 @@ namespace VPECTRLLib
 		
 		[DispId(11)]
 		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
-		void DoPrintDevData([In()] int page, out int ResultingAction);
+		void DoPrintDevData([In()] int page, ref int ResultingAction);
 		
 		/// <summary>
 		/// CanClose is written back to the control, which uses it to decide whether its window may
@@ -77,7 +77,7 @@ namespace VPECTRLLib
 		/// </summary>
 		[DispId(12)]
 		[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
-		void RequestClose(out bool CanClose);
+		void RequestClose(ref bool CanClose);
 	}
 	
 	/// <summary>

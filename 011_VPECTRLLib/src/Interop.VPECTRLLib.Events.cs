@@ -48,31 +48,6 @@ namespace VPECTRLLib
 		public IVpeControlEvent_AfterControlExitEventHandler m_AfterControlExitDelegate;
 		public IVpeControlEvent_AfterControlChangeEventHandler m_AfterControlChangeDelegate;
 		public IVpeControlEvent_AfterFieldChangeEventHandler m_AfterFieldChangeDelegate;
-
-		// The event interface passes these results as out parameters; the handlers above take them by ref.
-		void IVpeControlEvent.RequestPrint(int Action, out int ResultingAction)
-		{
-			ResultingAction = 0;
-			RequestPrint(Action, ref ResultingAction);
-		}
-
-		void IVpeControlEvent.BeforePrintNewPage(int page, out int ResultingAction)
-		{
-			ResultingAction = 0;
-			BeforePrintNewPage(page, ref ResultingAction);
-		}
-
-		void IVpeControlEvent.DoPrintDevData(int page, out int ResultingAction)
-		{
-			ResultingAction = 0;
-			DoPrintDevData(page, ref ResultingAction);
-		}
-
-		void IVpeControlEvent.RequestClose(out bool CanClose)
-		{
-			CanClose = true;
-			RequestClose(ref CanClose);
-		}
 	}
 
 	internal sealed partial class IVpeControlEvent_EventProvider
