@@ -153,7 +153,7 @@ Public Class dlgVideoPlayBackProperties
             Me.sliGamma.Value = m_fGamma * coGammaFak
             Me.lblGamma.Text = m_fGamma.ToString("0.000")
             Me.lblPlaybackRate.Text = m_fPlaybackRate.ToString("0.0")
-            Me.sliAspectRatio.Value = m_fAspectRatio * coVideoAspectFak
+            Me.sliAspectRatio.Value = Math.Max(Me.sliAspectRatio.Minimum, Math.Min(Me.sliAspectRatio.Maximum, m_fAspectRatio * coVideoAspectFak))
             Me.lblAspectRatio.Text = m_fAspectRatio.ToString("0.00")
             Me.sliVolume.Value = m_iVolume
             Me.lblVolume.Text = m_iVolume.ToString()
@@ -329,7 +329,7 @@ Public Class dlgVideoPlayBackProperties
             Else
                 m_fAspectRatio = 0.0#
             End If
-            Me.sliAspectRatio.Value = m_fAspectRatio * coVideoAspectFak
+            Me.sliAspectRatio.Value = Math.Max(Me.sliAspectRatio.Minimum, Math.Min(Me.sliAspectRatio.Maximum, m_fAspectRatio * coVideoAspectFak))
             Me.lblAspectRatio.Text = m_fAspectRatio.ToString("0.00")
             oGarlezaPlayer.SetValue(TORLATIX.Tech.Multimedia.clsVideoPlayback.enmVPFuncID.eVPFun_VideoAspectX, m_fVideoAspectX)
             oGarlezaPlayer.SetValue(TORLATIX.Tech.Multimedia.clsVideoPlayback.enmVPFuncID.eVPFun_VideoAspectY, m_fVideoAspectY)
