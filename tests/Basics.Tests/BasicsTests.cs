@@ -127,11 +127,13 @@ namespace Basics.Tests {
     public void MessagesReachTheMonitorFilteredByType() {
       string id = Guid.NewGuid().ToString("N");
       DebugOutput.WriteTypedMessage(DebugOutput.DebMsgTypes.Error, "Cls", "Proc", "error " + id);
+      DebugOutput.WriteTypedMessage(DebugOutput.DebMsgTypes.Error, "Cls", "Proc", "Größe " + id);
       DebugOutput.WriteTypedMessage(DebugOutput.DebMsgTypes.Info, "Cls", "Proc", "info " + id, 0);
       DebugOutput.WriteTCMessage(DebugOutput.DebMsgTypes.Exception, DebugOutput.DebMsgClasses.System, "Cls", "Proc", "exception " + id, 2);
       DebugOutput.WriteTCMessage(DebugOutput.DebMsgTypes.DebugInfo, DebugOutput.DebMsgClasses.System, "Cls", "Proc", "debug " + id, 0);
       string log = Monitor();
       Assert.That(log, Does.Contain("Cls.Proc(): LT03, Error: error " + id));
+      Assert.That(log, Does.Contain("Cls.Proc(): LT03, Error: Größe " + id));
       Assert.That(log, Does.Contain("  Cls.Proc(): LT04 ***, Exception: exception " + id));
       Assert.That(log, Does.Not.Contain("info " + id));
       Assert.That(log, Does.Not.Contain("debug " + id));
@@ -185,6 +187,7 @@ namespace Basics.Tests {
       Assert.That(lang.Translate("Messages", "Eq", "?"), Is.EqualTo("a=b"));
       Assert.That(lang.Translate("Messages", "Missing", "default"), Is.EqualTo("default"));
       Assert.That(lang.GetISOLanguage(TORLATIXLanguage.eLanguages.lngUK), Is.EqualTo("en-GB"));
+      Assert.That(new System.Globalization.CultureInfo(lang.GetISOLanguage(TORLATIXLanguage.eLanguages.lngROMANIA)).Name, Is.EqualTo("ro-RO"));
 
       Form frm = new Form { Name = "frmTest", Text = "designer" };
       Panel panel = new Panel { Name = "panel1" };

@@ -71,6 +71,10 @@ namespace ImageProcessing.Tests
 
             clsBMP half = new clsBMP(png, clsBMP.enmLoadScaleFactor.ONEHALF);
             Assert.AreEqual(new Size(20, 15), new Size(half.width, half.height));
+            clsBMP.USEIPP = true;
+            half = new clsBMP(png, clsBMP.enmLoadScaleFactor.ONEHALF);
+            clsBMP.USEIPP = false;
+            Assert.AreEqual(new Size(20, 15), new Size(half.width, half.height));
             clsBMP crop = new clsBMP(png, new Rectangle(30, 20, 50, 50));
             Assert.AreEqual(new Size(10, 10), new Size(crop.width, crop.height));
             Assert.AreEqual(src.GetPixel(31, 22), crop.bitmap.GetPixel(1, 2));
@@ -170,6 +174,18 @@ namespace ImageProcessing.Tests
             Assert.AreEqual(0, img.bitmap.GetPixel(5, 5).R);
             Assert.AreEqual(255, img.bitmap.GetPixel(9, 5).R);
             Assert.AreEqual(0, img.bitmap.GetPixel(15, 5).R);
+
+            // A bright disc: its edges fall and rise in every direction, and the thinned ring is
+            // its own mirror image.
+            Bitmap disc = new Bitmap(41, 41, PixelFormat.Format24bppRgb);
+            for (int y = 0; y < 41; y++)
+                for (int x = 0; x < 41; x++)
+                    disc.SetPixel(x, y, (x - 20) * (x - 20) + (y - 20) * (y - 20) <= 144 ? Color.FromArgb(200, 200, 200) : Color.FromArgb(40, 40, 40));
+            clsBMP ring = new clsBMP(disc);
+            ring.NonMaxSuppression(ring.Rect, true, true);
+            for (int y = 0; y < 41; y++)
+                for (int x = 0; x < 20; x++)
+                    Assert.AreEqual(ring.bitmap.GetPixel(x, y), ring.bitmap.GetPixel(40 - x, y), "at {0},{1}", x, y);
         }
 
         static int BruteMedian(Bitmap b, int x, int y, int r, Func<Color, int> channel)
@@ -312,6 +328,11 @@ namespace ImageProcessing.Tests
             clsBMP canvas = new clsBMP(Filled(30, 10, Color.Black, g => { }));
             canvas.FillImage(right, new Rectangle(20, 2, 5, 5), 3, 4);
             Assert.AreEqual(src.GetPixel(21, 3), canvas.bitmap.GetPixel(4, 5));
+
+            // A right region shorter than the left one leaves the rows below it empty.
+            joined = new clsBMP(left, new Rectangle(0, 0, 12, 10), right, new Rectangle(12, 0, 18, 5));
+            Assert.AreEqual(src.GetPixel(20, 4), joined.bitmap.GetPixel(20, 4));
+            Assert.AreEqual(Color.FromArgb(0, 0, 0), joined.bitmap.GetPixel(20, 7));
         }
 
         [Test]

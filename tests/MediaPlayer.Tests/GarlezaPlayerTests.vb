@@ -60,6 +60,11 @@ Public Class GarlezaPlayerTests
 
     <Test>
     Public Sub PropertiesDialogShowsTheClipAndSetsThePicture()
+        ' A cinema stream's 2.35:1 lies beyond the aspect slider's 2.0.
+        Dim oEngine As TORLATIX.Tech.Multimedia.clsVideoPlayback = CType(GetType(UsrMediaPlayerGarleza).GetField("oGarlezaComponent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(m_oPlayer), TORLATIX.Tech.Multimedia.clsVideoPlayback)
+        oEngine.SetValue(TORLATIX.Tech.Multimedia.clsVideoPlayback.enmVPFuncID.eVPFun_VideoAspectX, 2.35)
+        oEngine.SetValue(TORLATIX.Tech.Multimedia.clsVideoPlayback.enmVPFuncID.eVPFun_VideoAspectY, 1.0)
+        oEngine.SetValue(TORLATIX.Tech.Multimedia.clsVideoPlayback.enmVPFuncID.eVPFun_Volume, -2000)
         CType(Clips.Child(m_oPlayer, "btnProperties"), Button).PerformClick()
         Clips.Pump(0.3)
         Dim oDialog As Form = Application.OpenForms("dlgVideoPlayBackProperties")
@@ -67,11 +72,13 @@ Public Class GarlezaPlayerTests
         ' Xvfb has no window manager to activate the new window, as a desktop does on Show.
         GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oDialog, {EventArgs.Empty})
         Assert.That(Clips.Child(oDialog, "lblFrameSize").Text, [Is].EqualTo("160 x 120"))
+        Assert.That(Clips.Child(oDialog, "lblVolume").Text, [Is].EqualTo("-2000"))
         Dim oContrast As TrackBar = CType(Clips.Child(oDialog, "sliContrast"), TrackBar)
         oContrast.Value = 40
         Assert.That(Clips.Child(oDialog, "lblContrast").Text, [Is].EqualTo("40"))
         CType(Clips.Child(oDialog, "cmdSetDefaultValues"), Button).PerformClick()
         Assert.That(oContrast.Value, [Is].EqualTo(0))
+        Assert.That(oEngine.GetValue(TORLATIX.Tech.Multimedia.clsVideoPlayback.enmVPFuncID.eVPFur_Volume), [Is].EqualTo(0))
         CType(Clips.Child(oDialog, "OK_Button"), Button).PerformClick()
         Assert.That(oDialog.Visible, [Is].False)
     End Sub

@@ -148,7 +148,11 @@ namespace Video.Tests
 			InitAndOpen();
 			player.SetValue(F.SetLBrightness, 30);
 			player.SetValue(F.SetDGamma, 2.0);
-			string frameSize = null;
+			// A cinema stream's 2.35:1 lies beyond the aspect slider's 2.0.
+			player.SetValue(F.SetDAspectX, 2.35);
+			player.SetValue(F.SetDAspectY, 1.0);
+			player.SetValue(F.SetLVolume, -2000);
+			string frameSize = null, volume = null;
 			EventHandler press = null;
 			press = delegate
 			{
@@ -157,12 +161,15 @@ namespace Video.Tests
 				Application.Idle -= press;
 				Func<string, Control> field = name => (Control)dlg.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(dlg);
 				frameSize = field("lblFrameSize").Text;
+				volume = field("lblVolume").Text;
 				((Button)field("cmdSetDefaultValues")).PerformClick();
 				((Button)field("cmdOK")).PerformClick();
 			};
 			Application.Idle += press;
 			Assert.That(player.ExecuteFunction(F.ShowPropertiesDlg, "10;10"), Is.EqualTo(eMMRetCode.NoError));
 			Assert.That(frameSize, Is.EqualTo("320 x 240"));
+			Assert.That(volume, Is.EqualTo("-2000"));
+			Assert.That(player.GetValue(F.GetLVolume), Is.EqualTo(0));
 			Assert.That(player.GetValue(F.GetLBrightness), Is.EqualTo(0));
 			Assert.That(player.GetValue(F.GetDGamma), Is.EqualTo(1.0));
 		}
