@@ -103,22 +103,22 @@ namespace VPECTRLLib
 		}
 		
 		/// <summary>
-		/// With no handler registered, b stays at whatever value the control passed in, so the
-		/// control gets its own proposed action back. A registered handler must assign b, because
+		/// With no handler registered, ResultingAction stays at whatever value the control passed in, so the
+		/// control gets its own proposed action back. A registered handler must assign ResultingAction, because
 		/// the delegate takes it as an out parameter.
 		/// </summary>
-		public void RequestPrint(int a, ref int b)
+		public void RequestPrint(int Action, ref int ResultingAction)
 		{
-			if (m_RequestPrintDelegate != null) m_RequestPrintDelegate(a, out b);
+			if (m_RequestPrintDelegate != null) m_RequestPrintDelegate(Action, out ResultingAction);
 		}
 		
 		/// <summary>
 		/// Same rule as RequestPrint: with no handler, the page action the control passed in goes
 		/// back unchanged.
 		/// </summary>
-		public void BeforePrintNewPage(int a, ref int b)
+		public void BeforePrintNewPage(int page, ref int ResultingAction)
 		{
-			if (m_BeforePrintNewPageDelegate != null) m_BeforePrintNewPageDelegate(a, out b);
+			if (m_BeforePrintNewPageDelegate != null) m_BeforePrintNewPageDelegate(page, out ResultingAction);
 		}
 		
 		public void AfterCloseWindow()
@@ -126,9 +126,9 @@ namespace VPECTRLLib
 			if (m_AfterCloseWindowDelegate != null) m_AfterCloseWindowDelegate();
 		}
 		
-		public void DoObjectClicked(int a)
+		public void DoObjectClicked(int ObjectID)
 		{
-			if (m_DoObjectClickedDelegate != null) m_DoObjectClickedDelegate(a);
+			if (m_DoObjectClickedDelegate != null) m_DoObjectClickedDelegate(ObjectID);
 		}
 		
 		public void AfterAutoPageBreak()
@@ -146,55 +146,55 @@ namespace VPECTRLLib
 			if (m_BeforeMailDelegate != null) m_BeforeMailDelegate();
 		}
 		
-		public void AfterMail(int a)
+		public void AfterMail(int Result)
 		{
-			if (m_AfterMailDelegate != null) m_AfterMailDelegate(a);
+			if (m_AfterMailDelegate != null) m_AfterMailDelegate(Result);
 		}
 		
 		/// <summary>
-		/// With no handler, b goes back to the control with the value it came in with.
+		/// With no handler, ResultingAction goes back to the control with the value it came in with.
 		/// </summary>
-		public void DoPrintDevData(int a, ref int b)
+		public void DoPrintDevData(int page, ref int ResultingAction)
 		{
-			if (m_DoPrintDevDataDelegate != null) m_DoPrintDevDataDelegate(a, out b);
+			if (m_DoPrintDevDataDelegate != null) m_DoPrintDevDataDelegate(page, out ResultingAction);
 		}
 		
 		/// <summary>
-		/// With no handler, a keeps the value the control supplied, so the close decision is left
+		/// With no handler, CanClose keeps the value the control supplied, so the close decision is left
 		/// to the control.
 		/// </summary>
-		public void RequestClose(ref bool a)
+		public void RequestClose(ref bool CanClose)
 		{
-			if (m_RequestCloseDelegate != null) m_RequestCloseDelegate(out a);
+			if (m_RequestCloseDelegate != null) m_RequestCloseDelegate(out CanClose);
 		}
 		
-		public void AfterControlEnter(TVPEObject a)
+		public void AfterControlEnter(TVPEObject Obj)
 		{
-			if (m_AfterControlEnterDelegate != null) m_AfterControlEnterDelegate(a);
+			if (m_AfterControlEnterDelegate != null) m_AfterControlEnterDelegate(Obj);
 		}
 		
 		/// <summary>
-		/// With no handler, b keeps the value the caller passed, and the exit decision is left
+		/// With no handler, CanExit keeps the value the caller passed, and the exit decision is left
 		/// unchanged.
 		/// </summary>
-		public void RequestControlExit(TVPEObject a, ref bool b)
+		public void RequestControlExit(TVPEObject Obj, ref bool CanExit)
 		{
-			if (m_RequestControlExitDelegate != null) m_RequestControlExitDelegate(a, out b);
+			if (m_RequestControlExitDelegate != null) m_RequestControlExitDelegate(Obj, out CanExit);
 		}
 		
-		public void AfterControlExit(TVPEObject a)
+		public void AfterControlExit(TVPEObject Obj)
 		{
-			if (m_AfterControlExitDelegate != null) m_AfterControlExitDelegate(a);
+			if (m_AfterControlExitDelegate != null) m_AfterControlExitDelegate(Obj);
 		}
 		
-		public void AfterControlChange(TVPEObject a)
+		public void AfterControlChange(TVPEObject Obj)
 		{
-			if (m_AfterControlChangeDelegate != null) m_AfterControlChangeDelegate(a);
+			if (m_AfterControlChangeDelegate != null) m_AfterControlChangeDelegate(Obj);
 		}
 		
-		public void AfterFieldChange(TVPEField a)
+		public void AfterFieldChange(TVPEField Field)
 		{
-			if (m_AfterFieldChangeDelegate != null) m_AfterFieldChangeDelegate(a);
+			if (m_AfterFieldChangeDelegate != null) m_AfterFieldChangeDelegate(Field);
 		}
 		
 		/// <summary>
