@@ -350,9 +350,9 @@ Public Class ClsLanguageReader
     Private Function getRightPart(ByVal str As String) As String
         Dim value As String = ""
         If Not str = "" And StrContains(str, "=") Then
-            ' The value starts after the first "=", so "a=b=c" gives "b=c". When the line ends
-            ' with "=", the value is "", so "a=b=" gives "".
-            If Not str.LastIndexOf("=") = str.Length - 1 Then
+            ' The value starts after the first "=", so "a=b=c" gives "b=c". When the first "="
+            ' ends the line, the value is "", so "a=" gives "".
+            If Not str.IndexOf("=") = str.Length - 1 Then
                 value = str.Substring(str.IndexOf("=") + 1)
             End If
         End If
