@@ -134,7 +134,7 @@ Friend Class clsLanguageReader
         ConvertionTable.Add("en-IE", "IRELAND")
         ConvertionTable.Add("de-AT", "AUSTRIA")
         ConvertionTable.Add("pl-PL", "POLAND")
-        ConvertionTable.Add("pt-BR", "PORTUGAL")
+        ConvertionTable.Add("pt-PT", "PORTUGAL")
         ConvertionTable.Add("nn-NO", "NORWAY")
     End Sub
 
@@ -198,7 +198,7 @@ Friend Class clsLanguageReader
 
         Try                      'Pour chaque fichier
             ' Every file in the folder counts as a language. A missing folder leaves the list
-            ' empty without any message.
+            ' empty and the error is shown.
             res = Directory.GetFiles(Me.directorie)
             For Each path As String In res
                 lng = New clsLanguagesContainer
@@ -209,6 +209,7 @@ Friend Class clsLanguageReader
                 ListOflanguges.Add(lng)
             Next
         Catch ex As Exception
+            MessageBox.Show(ex.ToString)
         End Try
     End Sub
 
@@ -230,7 +231,7 @@ Friend Class clsLanguageReader
                 line = reader.ReadLine()
                 ' "[Main Form]" starts section "MainForm", since brackets and spaces are removed.
                 ' A field before any section, or a repeated field, throws. The Catch below
-                ' swallows it and the rest of the file is skipped.
+                ' passes it on and the rest of the file is skipped.
                 If Left(line, 1) = "[" Then
                     line = line.Replace("[", "").Replace("]", "").Replace(" ", "")
                     lng.setClass(line)
@@ -239,6 +240,7 @@ Friend Class clsLanguageReader
                 End If
             End While
         Catch ex As Exception
+            Throw
         Finally
             reader.Close()
         End Try
@@ -246,13 +248,13 @@ Friend Class clsLanguageReader
     End Sub
 
     ''' <summary>
-    ''' The value is the text after the first "=". "Title=A=B" gives "A=B", but "Title=A=" gives ""
-    ''' because the last "=" ends the line.
+    ''' The value is the text after the first "=". "Title=A=B" gives "A=B", and "Title=A=" gives "A=";
+    ''' "Title=" gives "".
     ''' </summary>
     Private Function getRightPart(ByVal str As String) As String
         Dim res As String = ""
         If Not str = "" And str.Contains("=") Then
-            If Not str.LastIndexOf("=") = str.Length - 1 Then
+            If Not str.IndexOf("=") = str.Length - 1 Then
                 res = str.Substring(str.IndexOf("=") + 1)
             End If
         End If
