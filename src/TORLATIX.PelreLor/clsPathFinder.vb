@@ -32,9 +32,9 @@ Friend Class clsPathFinder
     End Property
 
     Public Function GetListOfObservationFolders() As String()
-        ' Returns the full paths of the files directly inside the inspection folder.
-        ' Directory.GetFiles throws if that folder does not exist.
-        GetListOfObservationFolders = System.IO.Directory.GetFiles(AbsoluteObservationFolders)
+        ' Returns the full paths of the folders directly inside the inspection folder.
+        ' Directory.GetDirectories throws if that folder does not exist.
+        GetListOfObservationFolders = System.IO.Directory.GetDirectories(AbsoluteObservationFolders)
     End Function
 
     ' usefull sub path to be used when calling some other external function
@@ -187,8 +187,8 @@ Friend Class clsPathFinder
                 ' Only folders with numeric names count as observations.
                 If IsNumeric(oVfileinfo.Name) Then
                     iObservationNumber = CInt(oVfileinfo.Name)
-                    ' The number goes through CInt, so a folder named "007" is stored as "7".
-                    objMyArrayList.add(CStr(iObservationNumber))
+                    ' The folder name is stored as it is, so a folder named "007" stays "007".
+                    objMyArrayList.add(oVfileinfo.Name)
                 End If
             Next
             objMyArrayList.Sort()
