@@ -82,15 +82,16 @@ Public Class RPTItem
             ' Setting the alignment it already has is a no-op. Otherwise the old bit is cleared
             ' before the new one is set.
             If value = Alignment(lType) Then Exit Property
-            ' Xor clears the bit here because the getter has just shown it is set. Left has no
-            ' bit, so nothing is cleared for it.
+            ' Xor clears the right bit here because the getter has just shown it is set. Centre
+            ' clears both bits, since the right bit may also be set. Left has no bit, so nothing
+            ' is cleared for it.
             Select Case Alignment(lType)
                 Case HorizontalAlignment.Center
                     Select Case lType
                         Case c_lTypeCaption
-                            m_lFontAttrCaption = m_lFontAttrCaption Xor c_lFontBitCenter
+                            m_lFontAttrCaption = m_lFontAttrCaption And Not (c_lFontBitCenter Or c_lFontBitRight)
                         Case c_lTypeValue
-                            m_lFontAttrValue = m_lFontAttrValue Xor c_lFontBitCenter
+                            m_lFontAttrValue = m_lFontAttrValue And Not (c_lFontBitCenter Or c_lFontBitRight)
                     End Select
                 Case HorizontalAlignment.Right
                     Select Case lType
