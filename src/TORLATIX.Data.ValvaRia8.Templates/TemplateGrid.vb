@@ -71,9 +71,12 @@ Public Class TemplateGrid
 
     Public Function FieldExists(ByVal strName As String, ByVal VisibleOnly As Boolean) As Boolean
         Dim objField As TemplateField
-        ' A name that is not in the collection makes Item throw, so this never returns False for a
-        ' missing field.
-        objField = m_colFields.Item(strName)
+        ' A name that is not in the collection returns False.
+        If Not m_colFields.Contains(LCase(strName)) Then
+            FieldExists = False
+            Exit Function
+        End If
+        objField = m_colFields.Item(LCase(strName))
 
         If VisibleOnly And objField.Visible = False Then
             FieldExists = False
