@@ -214,7 +214,7 @@ Public Class ClsLanguageReader
         ConvertionTable.Add("en-IE", "IRELAND")
         ConvertionTable.Add("de-AT", "AUSTRIA")
         ConvertionTable.Add("pl-PL", "POLAND")
-        ConvertionTable.Add("pt-BR", "PORTUGAL")
+        ConvertionTable.Add("pt-PT", "PORTUGAL")
         ConvertionTable.Add("nn-NO", "NORWAY")
     End Sub
 
