@@ -39,7 +39,7 @@ Public Class Desk
         Directory.CreateDirectory(lng)
         File.Copy(Path.Combine(TestContext.CurrentContext.TestDirectory, "ValvaRiaPDFViewerLng", "UK_ValvaRiaPDFViewer.lng"), Path.Combine(lng, "UK_ValvaRiaPDFViewer.lng"))
         File.WriteAllLines(Path.Combine(lng, "TEST_ValvaRiaPDFViewer.lng"), {
-            "; a comment", "", "[Frm PDF Selection]", "MeText=a=b", "btnClose=", "Spaced = kept",
+            "; a comment", "", "[Frm PDF Selection]", "MeText=a=b", "btnClose=", "btnOpen=a=", "Spaced = kept",
             "[Second]", "MeText=second", "MeText=repeated", "afterRepeat=lost"})
         Dim reader As New ClsLanguageReader(lng)
         ClsLanguageReader.setLanguage("UK")

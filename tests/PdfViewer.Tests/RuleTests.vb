@@ -35,6 +35,7 @@ Public Class RuleTests
         Dim test As ClsLanguageContainer = ClsLanguageReader.getLangauge("test")
         Assert.That(test.getField("FrmPDFSelection", "MeText"), [Is].EqualTo("a=b"))
         Assert.That(test.getField("FrmPDFSelection", "btnClose"), [Is].EqualTo(""))
+        Assert.That(test.getField("FrmPDFSelection", "btnOpen"), [Is].EqualTo("a="))
         Assert.That(test.getField("FrmPDFSelection", "Spaced "), [Is].EqualTo(" kept"))
         Assert.That(test.getField("Second", "MeText"), [Is].EqualTo("second"))
         Assert.That(test.getField("Second", "afterRepeat"), [Is].EqualTo(""), "a repeated key stops the file")

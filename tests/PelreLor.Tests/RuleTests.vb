@@ -43,6 +43,11 @@ Public Class RuleTests
         Assert.That(seen, [Is].EqualTo({"3", "4", "10"}))
         f.GoPreviousObservation()
         Assert.That(f.ObservationFolder, [Is].EqualTo("4"))
+        Directory.CreateDirectory(Path.Combine(Tree.Project, "JointExplorer", "5", "1", "007"))
+        Dim zeros As clsPathFinder = Finder(Tree.Project, "5", "7")
+        zeros.ProbeFolders()
+        zeros.MoveOn()
+        Assert.That(Directory.Exists(zeros.AbsoluteCurrentObservationFolder), [Is].True, "a folder named 007")
     End Sub
 
     <Test>

@@ -126,6 +126,7 @@ Public Class TemplateParserTests
         Assert.IsTrue(oGrid.Field("s_status1").Visible)
         Assert.IsFalse(oGrid.Field("s_memo").Visible)
         Assert.IsFalse(oGrid.Fields(True).Contains("s_memo"))
+        Assert.IsFalse(oGrid.FieldExists("s_none", False))
         Assert.AreEqual("0.05", oGrid.Field("s_memo").FieldSize)
     End Sub
 
