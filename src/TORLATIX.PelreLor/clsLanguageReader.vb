@@ -230,8 +230,8 @@ Friend Class clsLanguageReader
             While (reader.Peek() <> -1)
                 line = reader.ReadLine()
                 ' "[Main Form]" starts section "MainForm", since brackets and spaces are removed.
-                ' A field before any section, or a repeated field, throws. The Catch below
-                ' passes it on and the rest of the file is skipped.
+                ' A field before any section, or a repeated field, throws; the exception goes
+                ' to the caller and the rest of the file is skipped.
                 If Left(line, 1) = "[" Then
                     line = line.Replace("[", "").Replace("]", "").Replace(" ", "")
                     lng.setClass(line)
@@ -239,8 +239,6 @@ Friend Class clsLanguageReader
                     lng.setField(getLeftPart(line), getRightPart(line))
                 End If
             End While
-        Catch ex As Exception
-            Throw
         Finally
             reader.Close()
         End Try
