@@ -139,7 +139,8 @@ Public Class frmViewerSearch
 
         For Each path As String In searchPath
             ' Only folders named DB, at any depth below each search path, are searched. A missing
-            ' search path throws out of this function.
+            ' search path is skipped; LoadINI has reported it.
+            If Not System.IO.Directory.Exists(path) Then Continue For
             For Each Dir As String In System.IO.Directory.GetDirectories(path, "DB", System.IO.SearchOption.AllDirectories) 'get all subdirs
 
                 txtOutput.Text &= "Directory: " & Dir & vbCrLf
