@@ -155,8 +155,12 @@ Public Class FrmPDFSelection
             Dim slistView As ListViewItem = objListView.SelectedItems(0)
             Debug.WriteLine(objListView.SelectedItems(0).SubItems(4))
             ' Only the first selected item is opened, by its column-4 path, in whatever program is
-            ' registered for the file type.
-            System.Diagnostics.Process.Start(objListView.SelectedItems(0).SubItems(4).Text)
+            ' registered for the file type. A file that cannot be opened is reported.
+            Try
+                System.Diagnostics.Process.Start(objListView.SelectedItems(0).SubItems(4).Text)
+            Catch ex As Exception
+                MessageBox.Show(objListView.SelectedItems(0).SubItems(4).Text & "  " & ex.Message, "ValvaRia PDF Reader", MessageBoxButtons.OK)
+            End Try
         End If
     End Sub
     Private Sub ListView_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles objListView.DoubleClick

@@ -59,6 +59,19 @@ Public Class JobTests
             form.btnRemovePDF.PerformClick()
             Assert.That(Rows(form), [Is].EqualTo({"a.pdf"}))
             Assert.That(File.Exists(Path.Combine(Desk.Root, "data", "Trash", "files", "B.PDF")), [Is].True)
+
+            ' A listed file removed meanwhile cannot be opened: a message says so.
+            File.Delete(Path.Combine(folder, "a.pdf"))
+            form.objListView.Items(0).Selected = True
+            Dim told As Boolean = False
+            WhenShown(Of Form)(Function(box)
+                                   If box Is form Then Return False
+                                   told = True
+                                   box.Close()
+                                   Return True
+                               End Function)
+            form.bntViewPDF.PerformClick()
+            Assert.That(told, [Is].True)
         End Using
     End Sub
 
