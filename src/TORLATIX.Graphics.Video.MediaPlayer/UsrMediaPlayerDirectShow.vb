@@ -449,9 +449,10 @@ Public Class UsrMediaPlayerDirectShow
                 OnControlMouseDoubleclick(Me, New MouseEventArgs(MouseButtons.Right, 0, 0, 0, 0))
             ' WM_MOUSEWHEEL. The scroll bar is moved first, then the host is notified.
             Case &H20A 'Mouse wheel scrolling
-                ' The high word of WParam is the signed wheel delta, e.g. 120 or -120 per
-                ' notch. Shifting the Int32 right keeps the sign.
-                Dim delta As Integer = m.WParam.ToInt32() >> 16  'Higher order bits holds the amount and direction
+                ' The high word of the low 32 bits of WParam is the signed wheel delta, e.g. 120
+                ' or -120 per notch; a 64-bit process may hand them on without the sign. Shifting
+                ' them to the top of the Int64 and back keeps the sign.
+                Dim delta As Integer = CInt(m.WParam.ToInt64() << 32 >> 48)  'Higher order bits holds the amount and direction
                 scrlbarPosition_MouseWheel(Me, New MouseEventArgs(MouseButtons.None, 0, 0, 0, delta))
                 OnControlMouseWheel(Me, New MouseEventArgs(MouseButtons.None, 0, 0, 0, delta))
 

@@ -745,9 +745,10 @@ Public Class UsrMediaPlayerGarleza
             OnControlMouseDoubleclick(Me, New MouseEventArgs(MouseButtons.Right, 0, 0, 0, 0))
         End If
         If m.Msg = WM_MOUSEWHEEL Then
-            ' The high word of WParam holds the signed wheel delta, in multiples of 120. The
-            ' arithmetic shift keeps the sign, so rolling toward the user gives a negative value.
-            ticksSinceStartup = m.WParam.ToInt32 >> 16
+            ' The high word of the low 32 bits of WParam holds the signed wheel delta, in multiples
+            ' of 120; a 64-bit process may hand them on without the sign. The arithmetic shift back
+            ' from the top of the Int64 keeps the sign, so rolling toward the user gives a negative value.
+            ticksSinceStartup = CInt(m.WParam.ToInt64 << 32 >> 48)
 
             scrlbarPosition_MouseWheel(Me, New MouseEventArgs(MouseButtons.None, 0, 0, 0, ticksSinceStartup))
 
