@@ -142,6 +142,14 @@ Public Class JobTests
     End Sub
 
     <Test>
+    Public Sub ReleaseMemory_DisposesThePlayerAndTheWindow()
+        host.Load("4", "1")
+        Dim w As frmMain = host.Window
+        w.ReleaseMemory()
+        Assert.That(w.AxWindowsMediaPlayer1.IsDisposed And w.IsDisposed, [Is].True)
+    End Sub
+
+    <Test>
     Public Sub ExitAndClosingTheWindow_AskTheHostToClose()
         host.Load("4", "1")
         Dim w As frmMain = host.Window

@@ -214,9 +214,10 @@ Namespace Windows
         Friend Sub ReleaseMemory()
 
 
-            ' The media player is disposed before the form itself.
-            Me.AxWindowsMediaPlayer1.Dispose()
+            ' The media player is disposed before the form itself; its handle is read while it
+            ' still has one.
             CloseHandle(Me.AxWindowsMediaPlayer1.Handle)
+            Me.AxWindowsMediaPlayer1.Dispose()
             Dispose(True)
 
 
