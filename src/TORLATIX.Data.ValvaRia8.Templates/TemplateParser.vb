@@ -372,6 +372,7 @@ Public Class TemplateParser
         oGrid = GetGrid(strName)
         Do While oReader.Peek <> -1
             oTmpField = New TemplateField()
+            stateBits = 0
             line = oReader.ReadLine.TrimStart
 
             If line.Equals("") Then
@@ -399,10 +400,11 @@ Public Class TemplateParser
             End If
 
             ' Example: "F1=s_name;3" gives strTMP "s_name;3". The name is the text before the
-            ' first ';', and Right(line, 8 - 7) takes "3" as the state bits.
+            ' first ';', and Right(line, 8 - 7) takes "3" as the state bits. "F2=s_memo" names the
+            ' field alone, with state bits 0.
             Dim strTMP As String = EqualationRightPart(line)
             If InStr(1, strTMP, ";", CompareMethod.Binary) = 0 Then
-                strStaticFieldName = Left(strTMP, Len(strTMP) - 1)
+                strStaticFieldName = strTMP
             Else
                 strStaticFieldName = Left(strTMP, InStr(1, strTMP, ";", CompareMethod.Binary) - 1)
                 stateBits = Microsoft.VisualBasic.Right(line, Len(strTMP) - InStrRev(strTMP, ";"))

@@ -128,6 +128,10 @@ Public Class TemplateParserTests
         Assert.IsFalse(oGrid.Fields(True).Contains("s_memo"))
         Assert.IsFalse(oGrid.FieldExists("s_none", False))
         Assert.AreEqual("0.05", oGrid.Field("s_memo").FieldSize)
+        ' A line without state bits links its whole field name, neither editable nor visible.
+        oGrid = ParseLines("[Grid grid_x]", "F1=x_one;3", "F2=x_two", "").GetGrid("grid_x")
+        Assert.AreEqual("x_two", oGrid.Field(2).StaticData.FieldName)
+        Assert.IsFalse(oGrid.Field(2).Editable Or oGrid.Field(2).Visible)
     End Sub
 
     <Test>
