@@ -552,7 +552,7 @@ Public Class UsrMediaPlayerGarleza
 
         ElseIf IsPaused() Then
 
-        Else
+        ElseIf Not bFinished Then
             Speed = 1
             'actualizar los datos del deslizador porque han llegado al final
             bFinished = True

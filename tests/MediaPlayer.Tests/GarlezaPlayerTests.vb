@@ -42,6 +42,17 @@ Public Class GarlezaPlayerTests
     End Sub
 
     <Test>
+    Public Sub WheelWhileStoppedDoesNotRaiseFinishedOnEveryTick()
+        m_oPlayer.PlayPause()
+        Clips.Pump(0.5)
+        m_oPlayer.Stop()
+        Dim oWndProc As Reflection.MethodInfo = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        oWndProc.Invoke(m_oPlayer, {Message.Create(m_oPlayer.Handle, &H20A, New IntPtr(120 << 16), IntPtr.Zero)})
+        Clips.Pump(1)
+        Assert.That(m_oEvents.FindAll(Function(s) s = "Finished").Count, [Is].LessThanOrEqualTo(1))
+    End Sub
+
+    <Test>
     Public Sub Seeks()
         m_oPlayer.CurrentPosition = 8
         Assert.That(m_oPlayer.CurrentPosition, [Is].EqualTo(8).Within(0.05))
