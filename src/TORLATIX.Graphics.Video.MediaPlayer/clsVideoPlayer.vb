@@ -244,6 +244,7 @@ Partial Friend Class clsVideoPlayer
                     ms.Write(tmpData, 0, tmpData.Length)
                 Next
 
+                ms.Position = 0
                 pix = Image.FromStream(ms)
                 objImage = clsAspectRatio.ResizeImage(CType(pix, Bitmap), m_PicRatio, New Size(-1, -1), False, Color.Black, New Drawing.Rectangle(0, 0, 0, 0))
                 Return objImage
@@ -256,7 +257,9 @@ Partial Friend Class clsVideoPlayer
     End Function
 
     Friend Sub DestroyAll()
-        ' The window is hidden and detached from its owner before the references are dropped.
+        ' The graph is stopped, and the window hidden and detached from its owner, before the
+        ' references are dropped.
+        If m_oMediaControl IsNot Nothing Then m_oMediaControl.Stop()
         If m_oVideoWindow IsNot Nothing Then
             m_oVideoWindow.Visible = 0
             m_oVideoWindow.Owner = 0
