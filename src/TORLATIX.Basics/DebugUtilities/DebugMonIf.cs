@@ -51,7 +51,10 @@ namespace TORLATIX.DebugUtilities
 
     #region CONSTRUCTORS
 
-    public DebugMonIf()
+    /// <summary>
+    /// No instance is made: every member is static.
+    /// </summary>
+    private DebugMonIf()
     {
     }
 
