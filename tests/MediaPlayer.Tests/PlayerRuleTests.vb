@@ -50,6 +50,11 @@ Public Class PlayerRuleTests
     End Sub
 
     <Test>
+    Public Sub DesignerCreatesTheAbstractControlAsItsConcreteClass()
+        Assert.That(ComponentModel.TypeDescriptor.CreateInstance(Nothing, GetType(AbstractDesignerUserControl), Nothing, Nothing), [Is].InstanceOf(Of AbstractDesignerUserControl))
+    End Sub
+
+    <Test>
     Public Sub AspectOfClipsAndGrabs()
         Assert.That(clsAspectRatio.GetClipAspectRatio(Clips.Wide), [Is].EqualTo(16 / 15).Within(0.001))
         Assert.That(clsAspectRatio.GetClipAspectRatio(Clips.Plain), [Is].EqualTo(1))
