@@ -159,7 +159,7 @@ Public Class FrmPDFSelection
             Try
                 System.Diagnostics.Process.Start(objListView.SelectedItems(0).SubItems(4).Text)
             Catch ex As Exception
-                MessageBox.Show(objListView.SelectedItems(0).SubItems(4).Text & "  " & ex.Message, "ValvaRia PDF Reader", MessageBoxButtons.OK)
+                MessageBox.Show(slistView.SubItems(4).Text & "  " & ex.Message, "ValvaRia PDF Reader", MessageBoxButtons.OK)
             End Try
         End If
     End Sub
