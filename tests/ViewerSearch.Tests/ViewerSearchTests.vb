@@ -162,7 +162,7 @@ Public Class ViewerSearchTests
     <Test>
     Public Sub Job2_ValueThatIsNowhereLeavesTheFormWithItsMessage()
         ' The first search path is missing: the others are searched.
-        WriteIni(Root("Gone") & ";" & Root("Area1") & ";" & Root("Area2"), "False", "")
+        WriteIni(Root("Gone") & ";" & Root("Area1") & ";" & Root("Area2"), "False", "MANHOLE=S_STARTNODE;SECTIONNAME=S_SECTIONNAME")
         OpenForm()
         Ctl(Of ComboBox)("cboParam").Text = "S_STARTNODE"
         Dim value As TextBox = Ctl(Of TextBox)("txtValue")
